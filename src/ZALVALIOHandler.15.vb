@@ -1,0 +1,37 @@
+Imports EarthSoft.EDP
+Imports Infragistics.Win.UltraWinGrid
+Imports Infragistics.Win.UltraWinGrid.Layout
+Imports EarthSoft.Common.Util
+Imports EarthSoft.Common.Security
+Imports EarthSoft.Common.DateFunctions
+Imports EarthSoft.Common.Network
+Imports EarthSoft.Common.DBUtils
+Imports EarthSoft.EDP.InterfaceManager.XMLManager
+Imports LogAccess = EDPLog.Log
+Imports EDPInterfaceTypes = EarthSoft.EDP.InterfaceManager.InterfaceTypes
+
+Partial Public Class ZALVALIOHandler
+    Inherits EddCustomHandler
+
+
+#Region "Data Validation Handler Methods"
+    ''' <summary>
+    ''' Parameters are Object, so e and edp are resolved late-bound at run time; e must expose Cell,
+    ''' and edp must expose AfterCellUpdate.
+    ''' </summary>
+    Private Sub Lithology_Refresh(ByVal sender As Object, ByVal e As Object, ByVal edp As Object)
+        Select Case e.Cell.Column.Key.ToLower
+            Case "material_type"
+                ' Re-runs each dependent classification cell through AfterCellUpdate so its checks
+                ' run against the new material type.
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("HYDROGEOLOGIC_UNIT"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("MAJOR_DIVISION"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("REG_SCALE_STRTIGRPHY"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("USGS_GWSI_CODES"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("HIGH_LEVEL_STRATUM"))
+            Case "Percent_Recovery"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("Percent_Recovery"))
+        End Select
+    End Sub
+#End Region
+End Class
