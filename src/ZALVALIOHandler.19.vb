@@ -34,9 +34,9 @@ Partial Public Class ZALVALIOHandler
             Case "county"
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("state"))
             Case "parent_subfacility_code"
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("parent_subfacility_code "))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("parent_subfacility_code"))
             Case "subfacility_code"
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("parent_subfacility_code "))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("parent_subfacility_code"))
         End Select
 
     End Sub

@@ -36,8 +36,8 @@ Partial Public Class ZALVALIOHandler
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells("seal_adequate_yn"))
             Case "vac_gauge_final", "vac_gauge_initial"
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells("vac_gauge_unit"))
-            Case "sample_date"
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells("sample_date"))
+            Case "sample_start_date"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells("sample_start_date"))
         End Select
     End Sub
 

@@ -87,19 +87,19 @@ Partial Public Class ZALVALIOHandler
       ' The event args carry the row's current value as the proposed value, so the handler checks
       ' the row without changing its data. The handler must not add or remove rows of the table
       ' being walked, since changing a collection during For Each throws.
-      Location_DataSourceColumnChanged(New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("loc_type"), rowD.Item("loc_type")))
+      Location_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("loc_type"), rowD.Item("loc_type")))
     Next
     For Each rowD As System.Data.DataRow In VI_Locations.Rows
-      VI_Locations_DataSourceColumnChanged(New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("loc_type"), rowD.Item("loc_type")))
+      VI_Locations_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("loc_type"), rowD.Item("loc_type")))
     Next
     For Each rowD As System.Data.DataRow In VI_Bldg_Address.Rows
-      VI_Bldg_Address_DataSourceColumnChanged(New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("building_code"), rowD.Item("building_code")))
+      VI_Bldg_Address_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("building_code"), rowD.Item("building_code")))
     Next
     For Each rowD As System.Data.DataRow In Sample.Rows
-      Sample_DataSourceColumnChanged(New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("sys_loc_code"), rowD.Item("sys_loc_code")))
+      Sample_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("sys_loc_code"), rowD.Item("sys_loc_code")))
     Next
     For Each rowD As System.Data.DataRow In VI_Sample.Rows
-      Sample_DataSourceColumnChanged(New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("sys_loc_code"), rowD.Item("sys_loc_code")))
+      VI_Sample_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("sys_loc_code"), rowD.Item("sys_loc_code")))
     Next
   End Sub
 

@@ -102,6 +102,28 @@ Partial Public Class ZALVALIOHandler
         Return _cachedIndex
     End Function
 
+    ''' <summary>
+    ''' The sample_id of the dt_sample row, in the target row's DataSet, whose sys_sample_code is the EDD
+    ''' row's, or -1 when there is none.
+    ''' </summary>
+    Private Function GetSampleId(eddRow As DataRow, targetRow As DataRow) As Integer
+        Dim rows() As DataRow = targetRow.Table.DataSet.Tables("dt_sample").Select(String.Format("sys_sample_code='{0}'", eddRow("sys_sample_code").ToString.Replace("'", "''")))
+        If rows.Length = 0 Then Return -1
+        Return CInt(rows(0)("sample_id"))
+    End Function
+
+    ''' <summary>
+    ''' The alternate key of a dt_test row, compared by value.
+    ''' </summary>
+    Private Structure TestAlternateKey
+        Dim sample_id As Integer
+        Dim analytic_method As String
+        Dim analysis_date As Date
+        Dim fraction As String
+        Dim test_type As String
+        Dim column_number As String
+    End Structure
+
 #Region "Checks to see if the table will be populated "
 
     Public Function Populate_dt_static_props(ByVal eddRow As DataRow) As Boolean

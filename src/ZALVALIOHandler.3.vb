@@ -141,6 +141,8 @@ Partial Public Class ZALVALIOHandler : Inherits EddCustomHandler
             AddHandler BasicChemistry.AfterDataLoad, AddressOf AfterDataLoad
 
             AddHandler Sample.RowChanged, AddressOf ERR20
+            AddHandler DataProvider.RowChanged, AddressOf DRP_CrossCheck
+            AddHandler DataProvider.RowDeleted, AddressOf DRP_CrossCheck
 
             '~~> Relationships
             Smp_TrsQc = CType(TestResultQC, EddTable).ParentRelations("FK_TestResultQC_Sample")
@@ -154,6 +156,7 @@ Partial Public Class ZALVALIOHandler : Inherits EddCustomHandler
             Subfacility_BldgAddress = Subfacility.ParentRelations("FK_Subfacility_VI_Bldg_Address")
 
             'DECODE LOOKUPS
+            Connection = Efd.package.Connection
 
             If Not Efd.package.Connection Is Nothing Then
                 ' The facility list is reloaded only when the connection uses site security.

@@ -161,7 +161,7 @@ Partial Public Class ZALVALIOHandler
 			Case "sys_sample_code" : Call ERR38(e) : Call ERR45(e) : Call ERR55(e)
 			Case "tracer_test_conducted_yn" : Call ERR82(e)
 			Case "vac_gauge_initial", "vac_gauge_final", "vac_gauge_unit" : Call ERR84(e)
-			Case "sample_date" : Call ERR107(e, VI_Sample)
+			Case "sample_start_date" : Call ERR107(e, VI_Sample)
 		End Select
 	End Sub
 
