@@ -57,6 +57,17 @@ Namespace EarthSoft.Common.Data
             End Get
         End Property
 
+        ''' <summary>Builds a new database file from a SQL script and connects to one of its facilities.</summary>
+        Public Shared Function Create(databaseFile As String, script As String, facilityId As Integer) As Connection
+            If IO.File.Exists(databaseFile) Then IO.File.Delete(databaseFile)
+            SqliteConnection.CreateFile(databaseFile)
+            Dim created As New Connection(databaseFile, facilityId)
+            Using connection As SqliteConnection = created.Open(), command As New SqliteCommand(script, connection)
+                command.ExecuteNonQuery()
+            End Using
+            Return created
+        End Function
+
         Private Function Open() As SqliteConnection
             Dim connection As New SqliteConnection("Data Source=" & _file & ";Version=3;FailIfMissing=True")
             connection.Open()
