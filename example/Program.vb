@@ -36,15 +36,16 @@ Module Program
         Console.WriteLine("Flagged after loading:")
         PrintFlags(efd, handler)
 
-        Dim locations As DataTable = efd.Tables("Location_v5")
-        If locations.Rows.Count > 0 Then
+        ' One user edit: the second sample's matrix becomes soil. Its QC rows are checked now that they are loaded.
+        Dim samples As DataTable = efd.Tables("Sample_v5")
+        If samples.Rows.Count > 1 Then
             Dim window As New HostWindow(efd)
-            Dim row As DataRow = locations.Rows(0)
+            Dim row As DataRow = samples.Rows(1)
             Console.WriteLine()
-            Console.WriteLine("Grid edit: {0} line {1}, county set to 999", locations.TableName, row("Line"))
-            window.EditCell(handler, row, "county", "999")
+            Console.WriteLine("Grid edit: {0} line {1}, sample_matrix_code set to SO", samples.TableName, row("Line"))
+            window.EditCell(handler, row, "sample_matrix_code", "SO")
             For Each cell As GridCell In window.CheckedCells
-                Console.WriteLine("  checked again: {0}", cell.Column.Key)
+                Console.WriteLine("  checked again: {0} = {1}", cell.Column.Key, cell.Text)
             Next
             Console.WriteLine("Flagged after the edit:")
             PrintFlags(efd, handler)
