@@ -4,11 +4,6 @@ Imports System.IO
 Imports EarthSoft.Common.Data
 
 Module Program
-    ''' <summary>The reference tables the host fills into the package when it opens a facility.</summary>
-    Private ReadOnly ReferenceTables() As String = {"dt_facility", "dt_location", "dt_subfacility", "dt_equipment",
-        "dt_building", "dt_task", "dt_treatment", "dt_cost", "rt_sample_type", "rt_matrix", "rt_county", "rt_analyte",
-        "rt_unit_conversion_factor", "rt_remap_detail", "rt_company", "st_group_type"}
-
     Function Main(args() As String) As Integer
         If args.Length < 2 Then
             Console.Error.WriteLine("Usage: Example.exe EDD_FOLDER FACILITY_SQL")
@@ -26,7 +21,7 @@ Module Program
 
         Dim database As String = Path.Combine(Path.GetTempPath(), "zalvalio-example.db")
         Dim efd As New EddFormatDefinition(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ZALVALIO.xsd"),
-                                           New EddPackage(Connection.Create(database, File.ReadAllText(args(1)), 1), ReferenceTables))
+                                           New EddPackage(Connection.Create(database, File.ReadAllText(args(1)), 1)))
         Dim handler As New ZALVALIOHandler
         handler.AddDataHandlers(efd)
         For Each table As EddTable In efd.LoadFolder(args(0))

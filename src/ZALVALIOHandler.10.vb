@@ -197,7 +197,7 @@ Partial Public Class ZALVALIOHandler
         ' An OUTDOOR location must also appear in VI_Outdoor_Locations. A null loc_type turns into
         ' an empty string and never matches OUTDOOR.
         If Not row.IsNull("sys_loc_code") AndAlso row("loc_type").ToString.ToUpperInvariant = "OUTDOOR" AndAlso _
-            VI_Outdoor_Locations.Rows.Cast(Of Object).Where(Function(dr As Object) dr.sys_loc_code = row("sys_loc_code")).Select(Function(dr As Object) dr).Count() = 0 Then
+            VI_Outdoor_Locations.Rows.Cast(Of Object).Where(Function(dr As Object) dr("sys_loc_code") = row("sys_loc_code")).Select(Function(dr As Object) dr).Count() = 0 Then
             AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR108)
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR108)

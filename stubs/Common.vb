@@ -43,17 +43,17 @@ Namespace EarthSoft.Common.Data
 
         Public SecurityMode As SecurityModes = SecurityModes.noSecurity
         Public FacilityId As Integer
-        Private ReadOnly _file As String
+        Public ReadOnly DatabaseFile As String
 
         Public Sub New(databaseFile As String, facilityId As Integer)
-            _file = databaseFile
+            Me.DatabaseFile = databaseFile
             Me.FacilityId = facilityId
         End Sub
 
         ''' <summary>The database's name: its file's name without the extension.</summary>
         Public ReadOnly Property Database As String
             Get
-                Return IO.Path.GetFileNameWithoutExtension(_file)
+                Return IO.Path.GetFileNameWithoutExtension(DatabaseFile)
             End Get
         End Property
 
@@ -69,7 +69,7 @@ Namespace EarthSoft.Common.Data
         End Function
 
         Private Function Open() As SqliteConnection
-            Dim connection As New SqliteConnection("Data Source=" & _file & ";Version=3;FailIfMissing=True")
+            Dim connection As New SqliteConnection("Data Source=" & DatabaseFile & ";Version=3;FailIfMissing=True")
             connection.Open()
             Return connection
         End Function

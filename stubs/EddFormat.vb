@@ -87,10 +87,16 @@ Namespace EarthSoft.EDP
 
         Public Connection As EarthSoft.Common.Data.Connection
 
-        ''' <summary>Fills each named reference table from the connection, as the host does on opening a facility.</summary>
-        Public Sub New(connection As EarthSoft.Common.Data.Connection, ParamArray tableNames() As String)
+        ''' <summary>The reference tables the host fills into the package when it opens a facility.</summary>
+        Public Shared ReadOnly FacilityTables() As String = {"dt_facility", "dt_location", "dt_subfacility", "dt_equipment",
+            "dt_building", "dt_task", "dt_treatment", "dt_cost", "rt_sample_type", "rt_matrix", "rt_county", "rt_analyte",
+            "rt_unit_conversion_factor", "rt_remap_detail", "rt_company", "st_group_type"}
+
+        ''' <summary>Opens a facility: fills the reference tables from the connection, keyed as in the database. With no connection the package starts empty.</summary>
+        Public Sub New(connection As EarthSoft.Common.Data.Connection)
             Me.Connection = connection
-            For Each name As String In tableNames
+            If connection Is Nothing Then Return
+            For Each name As String In FacilityTables
                 connection.Fill(Me, name, New EarthSoft.Common.Data.SafeSqlString("select * from " & name))
             Next
         End Sub
