@@ -96,8 +96,9 @@ Partial Public Class ZALVALIOHandler
             End If
         Catch ex As Exception
             ' Any failure, such as an analysis_date that CDate cannot convert, yields -1, the same
-            ' value as no matching test.
+            ' value as no matching test. The key is forgotten, so the next row is looked up afresh.
             _cachedIndex = -1
+            _alternateKey = Nothing
         End Try
         Return _cachedIndex
     End Function
