@@ -116,11 +116,11 @@ Namespace EarthSoft.EDP
             MyBase.New(name)
         End Sub
 
-        Public Sub RaiseBeforeDataLoad()
+        Friend Sub RaiseBeforeDataLoad()
             RaiseEvent BeforeDataLoad(Me)
         End Sub
 
-        Public Sub RaiseAfterDataLoad()
+        Friend Sub RaiseAfterDataLoad()
             RaiseEvent AfterDataLoad(Me)
         End Sub
 
