@@ -13,15 +13,23 @@ Friend Class Host
     Public ReadOnly Window As HostWindow
 
     Public Sub New(Optional withConnection As Boolean = True, Optional sqlServer As Boolean = False)
-        If withConnection Then
-            Dim script As String = File.ReadAllText(Path.Combine(RepositoryRoot, "example", "facility.sql"))
-            Connection = Connection.Create(Path.GetTempFileName(), script, 1)
-            If sqlServer Then Connection = New SqlConnection(Connection.DatabaseFile, 1)
-        End If
-        Efd = New EddFormatDefinition(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ZALVALIO.xsd"), New EddPackage(Connection))
+        Me.New(If(withConnection, OpenPackage(sqlServer), New EddPackage(Nothing)))
+    End Sub
+
+    ''' <summary>Wires a new handler to the format definition on a package the test has prepared.</summary>
+    Public Sub New(package As EddPackage)
+        Connection = package.Connection
+        Efd = New EddFormatDefinition(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ZALVALIO.xsd"), package)
         Handler.AddDataHandlers(Efd)
         Window = New HostWindow(Efd)
     End Sub
+
+    ''' <summary>A package opened on a new copy of the example's facility database.</summary>
+    Public Shared Function OpenPackage(Optional sqlServer As Boolean = False) As EddPackage
+        Dim script As String = File.ReadAllText(Path.Combine(RepositoryRoot, "example", "facility.sql"))
+        Dim created As Connection = Connection.Create(Path.GetTempFileName(), script, 1)
+        Return New EddPackage(If(sqlServer, New SqlConnection(created.DatabaseFile, 1), created))
+    End Function
 
     Public Shared ReadOnly Property RepositoryRoot As String
         Get

@@ -1,21 +1,7 @@
-Imports System.IO
 Imports EarthSoft.Common.Data
 
 ''' <summary>Job D1: AddDataHandlers joins the handler to the format as the host loads it.</summary>
 Public Class WiringTests
-    ''' <summary>A package opened on a new copy of the example's facility database.</summary>
-    Private Shared Function OpenPackage() As EddPackage
-        Dim script As String = File.ReadAllText(Path.Combine(Host.RepositoryRoot, "example", "facility.sql"))
-        Return New EddPackage(Connection.Create(Path.GetTempFileName(), script, 1))
-    End Function
-
-    ''' <summary>The format definition on a package, with a new handler's AddDataHandlers called on it.</summary>
-    Private Shared Function Wire(package As EddPackage) As EddFormatDefinition
-        Dim efd As New EddFormatDefinition(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ZALVALIO.xsd"), package)
-        Call New ZALVALIOHandler().AddDataHandlers(efd)
-        Return efd
-    End Function
-
     Private Shared Function Codes(table As DataTable, column As String) As String()
         Return table.Rows.Cast(Of DataRow).Select(Function(r) r(column).ToString).OrderBy(Function(c) c).ToArray
     End Function
@@ -24,8 +10,7 @@ Public Class WiringTests
     Public Sub WiringTheShippedSchemaLogsNoError()
         Dim appender As New log4net.Appender.MemoryAppender
         log4net.Config.BasicConfigurator.Configure(appender)
-        Wire(OpenPackage())
-        Wire(New EddPackage(Nothing))
+        Dim online As New Host(Host.OpenPackage()), offline As New Host(New EddPackage(Nothing))
         Assert.DoesNotContain(appender.GetEvents, Function(e) e.LoggerName = GetType(ZALVALIOHandler).FullName AndAlso e.Level >= log4net.Core.Level.Error)
     End Sub
 
@@ -77,13 +62,13 @@ Public Class WiringTests
 
     <Fact>
     Public Sub WqxRowsAreDroppedOnlyWithAConnection()
-        Dim online As EddPackage = Wire(OpenPackage()).package
+        Dim online As EddPackage = New Host(Host.OpenPackage()).Efd.package
         Assert.Equal({"EB", "FB", "FD", "LB", "MS", "MSD", "N", "TB"}, Codes(online.Tables("rt_sample_type"), "sample_type_code"))
         Assert.DoesNotContain("WX", Codes(online.Tables("rt_matrix"), "matrix_code"))
         ' A package saved from the facility, opened with no connection, keeps its rows.
-        Dim saved As EddPackage = OpenPackage()
+        Dim saved As EddPackage = Host.OpenPackage()
         saved.Connection = Nothing
-        Wire(saved)
+        Dim wired As New Host(saved)
         Assert.Contains("QCX", Codes(saved.Tables("rt_sample_type"), "sample_type_code"))
         Assert.Contains("WX", Codes(saved.Tables("rt_matrix"), "matrix_code"))
     End Sub
@@ -114,10 +99,10 @@ Public Class WiringTests
     <Fact>
     Public Sub FacilitiesAreReloadedOnlyUnderSiteSecurity()
         For Each mode As Connection.SecurityModes In {Connection.SecurityModes.noSecurity, Connection.SecurityModes.siteSecurity}
-            Dim package As EddPackage = OpenPackage()
+            Dim package As EddPackage = Host.OpenPackage()
             package.Connection.SecurityMode = mode
             package.Tables("dt_facility").Rows.Add(99)
-            Wire(package)
+            Dim wired As New Host(package)
             Assert.Equal(If(mode = Connection.SecurityModes.siteSecurity, {"1", "2"}, {"1", "2", "99"}), Codes(package.Tables("dt_facility"), "facility_id"))
         Next
     End Sub
