@@ -79,12 +79,11 @@ Partial Public Class ZALVALIOHandler
         If relation.ParentTable.Rows.Count > 0 Then
             With e.Row
                 ' Any exception, such as CDate failing on a non-date value, is swallowed and
-                ' leaves the current Err09 state unchanged.
+                ' clears Err09, as a date that is not there.
                 Try
-                    ' The parent row is cached in sampleRow and looked up again only when
-                    ' sys_sample_code changes. The cache is keyed by sample code alone, not by
-                    ' relation.
-                    If sampleRow Is Nothing OrElse Not sampleRow.Item("sys_sample_code").ToString.Equals(.Item("sys_sample_code")) Then
+                    ' The parent row is cached in sampleRow and looked up again when the relation's
+                    ' parent table or sys_sample_code changes, or when the cached row was deleted.
+                    If sampleRow Is Nothing OrElse sampleRow.Table IsNot relation.ParentTable OrElse sampleRow.RowState = DataRowState.Deleted OrElse sampleRow.RowState = DataRowState.Detached OrElse Not sampleRow.Item("sys_sample_code").ToString.Equals(.Item("sys_sample_code")) Then
                         sampleRow = relation.GetParentRow(e.Row)
                         ' With no parent row the method returns without touching Err09, so a flag
                         ' set earlier stays on the row.
@@ -108,7 +107,7 @@ Partial Public Class ZALVALIOHandler
                         RemoveError(e.Row, .Table.Columns(date_field), EddErrors.Err09)
                     End If
                 Catch ex As Exception
-
+                    RemoveError(e.Row, .Table.Columns(date_field), EddErrors.Err09)
                 End Try
 
             End With
@@ -231,8 +230,8 @@ Partial Public Class ZALVALIOHandler
                 .Item("result_type_code").ToString.ToLower = "trg" AndAlso _
                 .Item("reportable_result").ToString.ToLower = "yes" Then
 
-                ' Comment rows return before the search without clearing Err20.
-                If IsCommentRow(e.Row) Then Return
+                ' Comment rows clear Err20 and return before the search.
+                If IsCommentRow(e.Row) Then RemoveError(e.Row, e.Row.Table.Columns("reportable_result"), EddErrors.Err20) : Return
 
                 Dim dt As DataTable = .Table
                 ' Another row with the same sample, fraction, method and CAS number that is also

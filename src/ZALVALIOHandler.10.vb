@@ -194,10 +194,10 @@ Partial Public Class ZALVALIOHandler
     Private Sub ERR78(ByVal e As System.Data.DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
 
-        ' An OUTDOOR location must also appear in VI_Outdoor_Locations. A null loc_type turns into
-        ' an empty string and never matches OUTDOOR.
+        ' An OUTDOOR location must also appear, on a row not deleted, in VI_Outdoor_Locations. A
+        ' null loc_type turns into an empty string and never matches OUTDOOR.
         If Not row.IsNull("sys_loc_code") AndAlso row("loc_type").ToString.ToUpperInvariant = "OUTDOOR" AndAlso _
-            VI_Outdoor_Locations.Rows.Cast(Of Object).Where(Function(dr As Object) dr("sys_loc_code") = row("sys_loc_code")).Select(Function(dr As Object) dr).Count() = 0 Then
+            VI_Outdoor_Locations.Rows.Cast(Of Object).Where(Function(dr As Object) dr.RowState <> DataRowState.Deleted AndAlso dr("sys_loc_code") = row("sys_loc_code")).Select(Function(dr As Object) dr).Count() = 0 Then
             AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR108)
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR108)
@@ -538,7 +538,7 @@ Partial Public Class ZALVALIOHandler
         ' rows.
         If _formatDefinition.package.Tables.Contains("rt_remap_detail") AndAlso Not row.IsNull("material_type") AndAlso Not row.IsNull(geoUnitColumn) Then
             Dim matchColumn As String = row("material_type").ToString.ToLowerInvariant()
-            Dim validGeoRows() As DataRow = _formatDefinition.package.Tables("rt_remap_detail").Select(String.Format("remap_code='ZALVALIO_Lithology' and external_field='{0}' and external_value like '%{1}%' and internal_value='{2}'", geoUnitColumn, matchColumn.ToString.Replace("'", "''"), row(geoUnitColumn).ToString.Replace("'", "''")))
+            Dim validGeoRows() As DataRow = _formatDefinition.package.Tables("rt_remap_detail").Select(String.Format("remap_code='ZALVALIO_Lithology' and external_field='{0}' and external_value like '%{1}%' and internal_value='{2}'", geoUnitColumn, System.Text.RegularExpressions.Regex.Replace(matchColumn.ToString.Replace("'", "''"), "[*%\[\]]", "[$0]"), row(geoUnitColumn).ToString.Replace("'", "''")))
             If IsValidGeoCode(validGeoRows, matchColumn) Then
                 RemoveError(e.Row, e.Row.Table.Columns(geoUnitColumn), EarthSoft.EDP.EddErrors.ERR124)
             Else

@@ -29,7 +29,7 @@ Partial Public Class ZALVALIOHandler
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("REG_SCALE_STRTIGRPHY"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("USGS_GWSI_CODES"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("HIGH_LEVEL_STRATUM"))
-            Case "Percent_Recovery"
+            Case "percent_recovery"
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("Percent_Recovery"))
         End Select
     End Sub

@@ -67,6 +67,8 @@ Partial Public Class ZALVALIOHandler
     Case "fraction"
     edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("leachate_date"))
     edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("leachate_method"))
+    edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("reportable_result"))
+    edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("result_type_code"))
     Case "interpreted_qualifiers"
     edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("validator_qualifiers"))
     edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("lab_qualifiers"))
@@ -98,7 +100,7 @@ Partial Public Class ZALVALIOHandler
     edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("result_value"))
     Case "result_value"
     edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("result_unit"))
-    Case "reportable_result", "sys_sample_code", "fraction"
+    Case "reportable_result", "sys_sample_code"
     edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("reportable_result"))
     edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("result_type_code"))
     Case "reporting_detection_limit"

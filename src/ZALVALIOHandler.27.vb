@@ -79,26 +79,32 @@ Partial Public Class ZALVALIOHandler
   End Sub
 
   ''' <summary>
-  ''' A delete anywhere re-runs the column-changed checks on every row of each table. Each table
-  ''' must be assigned and hold the named column before this runs, or the loop throws.
+  ''' A delete anywhere re-runs the column-changed checks on every row of each table, passing over
+  ''' deleted rows that stay until changes are accepted. Each table must be assigned and hold the
+  ''' named column before this runs, or the loop throws.
   ''' </summary>
   Private Sub GridRefreshRowDeleted(sender As Object, e As System.Data.DataRowChangeEventArgs)
     For Each rowD As System.Data.DataRow In Location.Rows
+      If rowD.RowState = DataRowState.Deleted Then Continue For
       ' The event args carry the row's current value as the proposed value, so the handler checks
       ' the row without changing its data. The handler must not add or remove rows of the table
       ' being walked, since changing a collection during For Each throws.
       Location_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("loc_type"), rowD.Item("loc_type")))
     Next
     For Each rowD As System.Data.DataRow In VI_Locations.Rows
+      If rowD.RowState = DataRowState.Deleted Then Continue For
       VI_Locations_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("loc_type"), rowD.Item("loc_type")))
     Next
     For Each rowD As System.Data.DataRow In VI_Bldg_Address.Rows
+      If rowD.RowState = DataRowState.Deleted Then Continue For
       VI_Bldg_Address_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("building_code"), rowD.Item("building_code")))
     Next
     For Each rowD As System.Data.DataRow In Sample.Rows
+      If rowD.RowState = DataRowState.Deleted Then Continue For
       Sample_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("sys_loc_code"), rowD.Item("sys_loc_code")))
     Next
     For Each rowD As System.Data.DataRow In VI_Sample.Rows
+      If rowD.RowState = DataRowState.Deleted Then Continue For
       VI_Sample_ColumnChanged(sender, New System.Data.DataColumnChangeEventArgs(rowD, rowD.Table.Columns("sys_loc_code"), rowD.Item("sys_loc_code")))
     Next
   End Sub

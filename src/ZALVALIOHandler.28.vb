@@ -673,6 +673,7 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
                 End If
 
                 If found = True Then
+                    RemoveError(e.Row, e.Row.Table.Columns("treatment_code"), EddErrors.UniqueKeyViolation)
                     Exit Sub
                 End If
 

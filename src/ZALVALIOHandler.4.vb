@@ -99,7 +99,6 @@ Partial Public Class ZALVALIOHandler
                         ERR244(New DataColumnChangeEventArgs(row, eddTable.Columns("parent_sample_code"), row("parent_sample_code")))
                     End If
                 Next
-            Case VI_Sample.TableName
                 For Each row As DataRow In VI_Locations.Rows
                     If (Not IsCommentRow(row)) Then
                         ERR190(New DataColumnChangeEventArgs(row, eddTable.Columns("sys_loc_code"), row("sys_loc_code")))
@@ -145,7 +144,7 @@ Partial Public Class ZALVALIOHandler
         If eddRow.IsNull("material_type") Then Return Nothing
 
         'Grab all possible row matches from rt_remap_detail.
-        Dim matches() As DataRow = _formatDefinition.package.Tables("rt_remap_detail").Select(String.Format("remap_code='ZALVALIO_Lithology' and external_field='{0}' and external_value like '%{1}%'", unitCode, eddRow("material_type").ToString.Replace("'", "''")))
+        Dim matches() As DataRow = _formatDefinition.package.Tables("rt_remap_detail").Select(String.Format("remap_code='ZALVALIO_Lithology' and external_field='{0}' and external_value like '%{1}%'", unitCode, System.Text.RegularExpressions.Regex.Replace(eddRow("material_type").ToString.Replace("'", "''"), "[*%\[\]]", "[$0]")))
 
         'Sort out results - make sure that the external_value(s) being passed are exactly what are matched.
         Dim lineMaterial As String = eddRow("material_type").ToString.ToLowerInvariant

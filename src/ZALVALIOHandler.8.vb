@@ -414,11 +414,12 @@ Partial Public Class ZALVALIOHandler
             ' Any exception in this block is caught and ignored, which leaves prep_date's ERR28
             ' state as it was.
             Try
-                ' The parent sample row is kept from the previous call and reused while
-                ' sys_sample_code still matches, so consecutive results of one sample need only
-                ' one GetParentRow lookup. Equals takes the cell as an Object, so a null
-                ' sys_sample_code never matches and forces a new lookup.
-                If Me.sampleRow Is Nothing OrElse Not Me.sampleRow("sys_sample_code").ToString.Equals(.Item("sys_sample_code")) Then
+                ' The parent sample row is kept from the previous call and reused while the
+                ' relation's parent table and sys_sample_code still match and the row is not
+                ' deleted, so consecutive results of one sample need only one GetParentRow lookup.
+                ' Equals takes the cell as an Object, so a null sys_sample_code never matches and
+                ' forces a new lookup.
+                If Me.sampleRow Is Nothing OrElse Me.sampleRow.Table IsNot relation.ParentTable OrElse Me.sampleRow.RowState = DataRowState.Deleted OrElse Me.sampleRow.RowState = DataRowState.Detached OrElse Not Me.sampleRow("sys_sample_code").ToString.Equals(.Item("sys_sample_code")) Then
                     Me.sampleRow = relation.GetParentRow(e.Row)
                     If Me.sampleRow Is Nothing Then
                         RemoveError(e.Row, e.Row.Table.Columns("prep_date"), EarthSoft.EDP.EddErrors.ERR28)

@@ -381,7 +381,7 @@ Partial Public Class ZALVALIOHandler
                     RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.NO_SUBLOC_DB)
                 End If
                 If _formatDefinition.package.Connection IsNot Nothing Then
-                    If _formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and sys_loc_code='{1}'", _formatDefinition.package.Connection.FacilityId, subcode.Replace("'", "''"))).Length = 0 Then
+                    If _formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, subcode.Replace("'", "''"))).Length = 0 Then
                         If Not dbSysLocCodes.Contains(subcode) Then
                             Dim test = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, subcode.Replace("'", "''")))
 

@@ -156,8 +156,10 @@ Partial Public Class ZALVALIOHandler
                     ' number of decimals. Example: "41.123456" gives ".123456", length 7, which
                     ' meets the minimum (above 6). Nine decimals give length 10, which exceeds the
                     ' maximum (above 9). So six to eight decimals pass. Decimal keeps trailing
-                    ' zeros from the text, so "41.100000" counts as six decimals.
-                    latitude = CDec(row("Latitude").ToString) : locIDDecimalLength = latitude.ToString.Substring(latitude.ToString.IndexOf(".")).Length
+                    ' zeros from the text, so "41.100000" counts as six decimals. The value is
+                    ' written with a point whatever the culture, and a whole number counts as the
+                    ' point alone, length 1, which is below the minimum.
+                    latitude = CDec(row("Latitude").ToString) : locIDDecimalLength = (latitude.ToString(CultureInfo.InvariantCulture) & ".").Split("."c)(1).Length + 1
                     If locIDDecimalLength > 6 Then
                         RemoveError(e.Row, row.Table.Columns("Latitude"), SC.Lat_Long_Min_Precision)
                     Else
@@ -175,7 +177,7 @@ Partial Public Class ZALVALIOHandler
                 End If
 
                 If Not row.IsNull("longitude") AndAlso Decimal.TryParse(row.Item("longitude").ToString, longitude) Then
-                    longitude = CDec(row("Longitude").ToString) : locIDDecimalLength = longitude.ToString.Substring(longitude.ToString.IndexOf(".")).Length
+                    longitude = CDec(row("Longitude").ToString) : locIDDecimalLength = (longitude.ToString(CultureInfo.InvariantCulture) & ".").Split("."c)(1).Length + 1
                     If locIDDecimalLength > 6 Then
                         RemoveError(e.Row, row.Table.Columns("Longitude"), SC.Lat_Long_Min_Precision)
 
@@ -258,8 +260,8 @@ Partial Public Class ZALVALIOHandler
 
         ' Both bounds are inclusive: a value equal to lowdate or highdate is itself flagged with
         ' DateNearFail.
-        Dim lowdate As Date = CDate("1/1/1900")
-        Dim highdate As Date = CDate("12/31/2100")
+        Dim lowdate As Date = #1/1/1900#
+        Dim highdate As Date = #12/31/2100#
 
         Dim dateColumnName As String
         Select Case eddTable.TableName
@@ -400,7 +402,7 @@ Partial Public Class ZALVALIOHandler
                 field = "cas_rn"
         End Select
         'only need to do this logic if the change was to the field we are using the lookup rt_analytes table:
-        If row.IsNull("chemical_name") Then Return
+        If row.IsNull("chemical_name") OrElse Not _formatDefinition.package.Tables.Contains("rt_analyte") Then Return
 
         Dim dt As DataTable = _formatDefinition.package.Tables("rt_analyte")
         Dim rows() As DataRow = dt.Select(String.Format("chemical_name='{0}'", row("chemical_name").ToString.Replace("'", "''")))
@@ -469,10 +471,10 @@ Partial Public Class ZALVALIOHandler
 				addRelation = True
 				DP_HasDataRow = False
 
-				' After a delete the whole table is rescanned. If no data row remains, the
-				' relations are removed and DP_HasDataRow goes back to False.
+				' After a delete the whole table is rescanned, passing over deleted rows. If no
+				' data row remains, the relations are removed and DP_HasDataRow goes back to False.
 				For Each row As DataRow In e.Row.Table.Rows
-					If Not IsEmptyRow(row) AndAlso Not IsCommentRow(row) Then
+					If row.RowState <> DataRowState.Deleted AndAlso Not IsEmptyRow(row) AndAlso Not IsCommentRow(row) Then
 						addRelation = False
 						DP_HasDataRow = True
 						Exit For

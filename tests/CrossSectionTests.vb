@@ -58,6 +58,22 @@ Public Class CrossSectionTests
     End Sub
 
     <Fact>
+    Public Sub RowsDeletedAfterChangesAreAcceptedAreLeftOutOfTheRechecks()
+        Dim h As New Host()
+        Dim viLoc As DataRow = h.Add("VI_Locations_v5", "sys_loc_code=SS-01", "loc_type=OUTDOOR")
+        Dim other As DataRow = h.Add("VI_Locations_v5", "sys_loc_code=SS-02", "loc_type=INDOOR")
+        Dim viSample As DataRow = h.Add("VI_Samples_v5", "sys_sample_code=SS-02-0601", "sys_loc_code=SS-02")
+        Dim outdoor As DataRow = h.Add("VI_Outdoor_Locations_v5", "sys_loc_code=SS-01")
+        Assert.DoesNotContain(EddErrors.ERR39, Host.Codes(viSample, "sys_loc_code"))
+        h.Efd.AcceptChanges()
+        ' A deleted row stays in its section, marked deleted, until changes are accepted again.
+        other.Delete()
+        Assert.Contains(EddErrors.ERR39, Host.Codes(viSample, "sys_loc_code"))
+        outdoor.Delete()
+        Assert.Contains(EddErrors.ERR108, Host.Codes(viLoc, "sys_loc_code"))
+    End Sub
+
+    <Fact>
     Public Sub NewLocationRowsRecheckSamplesThatNameThem()
         Dim h As New Host()
         Dim sample As DataRow = h.Add("Sample_v5", "sys_sample_code=MW-10-0601", "sys_loc_code=MW-10")
@@ -78,6 +94,20 @@ Public Class CrossSectionTests
         Assert.Empty(Host.Codes(building, "building_code"))
         h.Add("Subfacility_v5", "subfacility_code=BLDG-100")
         Assert.Contains(EddErrors.ERR236, Host.Codes(building, "building_code"))
+    End Sub
+
+    <Fact>
+    Public Sub ResultDatesAreComparedWithTheSampleOfTheirOwnSection()
+        Dim h As New Host()
+        h.Add("Sample_v5", "sys_sample_code=MW-10-0601", "sample_date=2026-06-01")
+        h.Add("VI_Samples_v5", "sys_sample_code=MW-10-0601", "sample_start_date=2026-06-10")
+        Dim result As DataRow = h.Add("TestResultQC_v5", "sys_sample_code=MW-10-0601", "analysis_date=2026-06-05")
+        Dim viResult As DataRow = h.Add("VI_TestResultsQC_v5", "sys_sample_code=MW-10-0601", "analysis_date=2026-06-05", "prep_date=2026-06-04")
+        Assert.Empty(Host.Codes(result, "analysis_date"))
+        Assert.Contains(EddErrors.Err09, Host.Codes(viResult, "analysis_date"))
+        Assert.Contains(EddErrors.ERR28, Host.Codes(viResult, "prep_date"))
+        result("prep_date") = "2026-05-30"
+        Assert.Contains(EddErrors.ERR28, Host.Codes(result, "prep_date"))
     End Sub
 
     <Fact>

@@ -50,6 +50,12 @@ Public Class DataProviderTests
             Assert.True(Column(h, link).ParentRelations Is Nothing OrElse Column(h, link).ParentRelations.Count = 0)
             Assert.Same(lookup, Column(h, link).Lookup)
         Next
+        ' A row deleted after changes are accepted stays in the section, marked deleted, and counts as gone.
+        Dim accepted As DataRow = h.Add("DataProvider_v5", "data_provider=ACME")
+        h.Efd.AcceptChanges()
+        Assert.True(h.Efd.Relations.Contains(RelationName(Linked(0))))
+        accepted.Delete()
+        Assert.False(h.Efd.Relations.Contains(RelationName(Linked(0))))
     End Sub
 
     <Fact>

@@ -21,6 +21,8 @@ Public Class FieldCheckTests
             Assert.Equal("Benzene", h.Add(pair(0), pair(1) & "=71-43-2")("chemical_name"))
             Assert.Equal("108-88-3", h.Add(pair(0), "chemical_name=Toluene")(pair(1)))
         Next
+        ' A package without rt_analyte fills nothing.
+        Assert.True(New Host(False).Add("TestResultQC_v5", "chemical_name=Benzene").IsNull("cas_rn"))
     End Sub
 
     <Fact>
@@ -36,12 +38,16 @@ Public Class FieldCheckTests
     <Fact>
     Public Sub LithologyUnitCodesAreFilledFromTheRemapTable()
         Dim h As New Host()
-        h.Load({"Lithology_v5", "sys_loc_code|material_type|MAJOR_DIVISION", "SB-01|Sand|", "SB-01|silty sand|FILL", "SB-01|silt|", "SB-01|granite|"})
+        h.Load({"Lithology_v5", "sys_loc_code|material_type|MAJOR_DIVISION", "SB-01|Sand|", "SB-01|silty sand|FILL", "SB-01|silt|", "SB-01|granite|", "SB-01|sand [90%]|"})
         Dim units = Function(i As Integer) {"MAJOR_DIVISION", "USGS_GWSI_CODES", "HIGH_LEVEL_STRATUM"}.Select(Function(c) h.Table("Lithology_v5").Rows(i)(c).ToString).ToArray
         Assert.Equal({"SANDS", "112OTSH", "UNCONSOLIDATED"}, units(0))
         Assert.Equal({"FILL", "", "UNCONSOLIDATED"}, units(1))
         Assert.Equal({"SILTS & CLAYS", "112TILL", "UNCONSOLIDATED"}, units(2))
         Assert.Equal({"", "", ""}, units(3))
+        Assert.Equal({"", "", ""}, units(4))
+        ' A unit code is checked against the remap table when its material type is edited.
+        h.Edit(h.Table("Lithology_v5").Rows(0), "material_type", "sand [90%]")
+        Assert.Contains(EddErrors.ERR124, Host.Codes(h.Table("Lithology_v5").Rows(0), "MAJOR_DIVISION"))
     End Sub
 
     <Fact>
@@ -120,6 +126,14 @@ Public Class FieldCheckTests
             h.Edit(row, pair(1), "2100-12-30")
             Assert.False(flagged(), pair(0))
         Next
+        ' The bounds hold in a culture that writes the day before the month.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Assert.Contains(SC.DateNearFail, Host.Codes(h.Add("Sample_v5", "sample_date=2100-12-31"), "sample_date"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
@@ -150,11 +164,21 @@ Public Class FieldCheckTests
     End Sub
 
     <Fact>
+    Public Sub TreatmentCodeFoundInTheFileClearsItsFlag()
+        Dim h As New Host()
+        Dim component As DataRow = h.Add("TreatmentSysComponents_v5", "treatment_code=SVE-9")
+        Assert.Contains(EddErrors.UniqueKeyViolation, Host.Codes(component, "treatment_code"))
+        h.Add("TreatmentSystem_v5", "treatment_code=SVE-9")
+        h.Edit(component, "treatment_code", "SVE-9")
+        Assert.Empty(Host.Codes(component, "treatment_code"))
+    End Sub
+
+    <Fact>
     Public Sub CommentRowsAreNotChecked()
         Dim h As New Host()
         Dim fields = {"loc_type=MW", "data_provider=UNK", "coord_sys_desc=LAT LONG", "latitude=0", "longitude=0", "datum_start_date=2020-01-01", "datum_value=5"}
         Dim checkedRow As DataRow = h.Add("Location_v5", {"sys_loc_code=MW/1"}.Concat(fields).ToArray)
-        Assert.Equal({EddErrors.ERR14, EddErrors.ERR37, EddErrors.ERR38, EddErrors.ERR45, EddErrors.ERR47, EddErrors.INVALID_CHARACTER, EddErrors.DATA_PROVIDER_WRONG}.OrderBy(Function(c) c), AllCodes(checkedRow))
+        Assert.Equal({EddErrors.ERR14, EddErrors.ERR37, EddErrors.ERR38, EddErrors.ERR45, EddErrors.ERR47, EddErrors.INVALID_CHARACTER, EddErrors.DATA_PROVIDER_WRONG, SC.Lat_Long_Min_Precision}.OrderBy(Function(c) c), AllCodes(checkedRow))
         Assert.Empty(AllCodes(h.Add("Location_v5", {"sys_loc_code=#MW/1"}.Concat(fields).ToArray)))
     End Sub
 
@@ -166,6 +190,8 @@ Public Class FieldCheckTests
         Assert.Empty(Host.Codes(row, "longitude"))
         h.Edit(row, "latitude", "42.123456")
         Assert.Empty(Host.Codes(row, "latitude"))
+        h.Edit(row, "latitude", "42")
+        Assert.Equal(SC.Lat_Long_Min_Precision, Assert.Single(Host.Codes(row, "latitude")))
         h.Edit(row, "longitude", "-74.123456789")
         Assert.Equal(SC.Lat_Long_Max_Precision, Assert.Single(Host.Codes(row, "longitude")))
     End Sub
