@@ -1,7 +1,5 @@
 Imports EarthSoft.Common
 Imports EarthSoft.EDP
-Imports EarthSoft.EDP.Utility
-Imports Infragistics.Win.UltraWinGrid
 Imports log4net
 Imports System.Data.OleDb
 Imports System.Data.Odbc

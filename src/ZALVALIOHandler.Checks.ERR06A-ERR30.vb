@@ -1,6 +1,4 @@
 Imports EarthSoft.EDP
-Imports EarthSoft.Common.ErrorTools
-Imports EarthSoft.Common.Collections
 Imports EarthSoft.Common.Data
 Imports EarthSoft.Common
 

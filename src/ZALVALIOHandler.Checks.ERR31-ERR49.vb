@@ -2,13 +2,9 @@ Option Strict Off
 Option Explicit On
 Imports EarthSoft.EDP
 Imports EarthSoft.Common.Data
-Imports EarthSoft.Common.Collections
 Imports System.String
 Imports EarthSoft.Common
 Imports System.Linq
-Imports EarthSoft.Common.Schema
-Imports System.Windows.Forms
-
 
 Partial Public Class ZALVALIOHandler
     Inherits EarthSoft.EDP.EddCustomHandler

@@ -1,11 +1,5 @@
-#Region "Imports statements"
-
 Imports EarthSoft.Common.Data
-Imports EarthSoft.Common.Globalization
-Imports EarthSoft.Common.Localization
 Imports EarthSoft.EDP
-
-#End Region
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

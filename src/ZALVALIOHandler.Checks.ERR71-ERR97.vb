@@ -1,14 +1,8 @@
-Imports System.Windows.Forms
-
 Imports EarthSoft.Common
 Imports EarthSoft.Common.Data
 Imports EarthSoft.EDP
-Imports EarthSoft.EDP.DataAccess
 
 Imports log4net
-Imports ZALVALIO.EDDCommon
-Imports EarthSoft.Common.Collections
-Imports Infragistics.Win.UltraWinGrid
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

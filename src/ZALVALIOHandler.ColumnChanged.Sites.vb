@@ -1,7 +1,5 @@
 Imports EarthSoft.EDP
 Imports EarthSoft.Common
-Imports EarthSoft.Common.Parsers
-
 
 Partial Public Class ZALVALIOHandler
 

@@ -1,13 +1,6 @@
 Imports System.Data
 Imports System.Data.SqlClient
-Imports EarthSoft.Common.IO
-Imports EarthSoft.Common.IO.File
-Imports EarthSoft.Common.Globalization
-Imports EarthSoft.Common.Collections
 Imports EarthSoft.EDP
-Imports EarthSoft.EDP.Calculations
-Imports EarthSoft.EDP.Facility
-Imports EarthSoft.EDP.UI
 
 Partial Public Class ZALVALIOHandler
 	Inherits EddCustomHandler

@@ -1,6 +1,5 @@
 Imports EarthSoft.EDP
 Imports EarthSoft.Common
-Imports EarthSoft.Common.Errors
 Imports EarthSoft.EDP.Checks
 
 Partial Public Class ZALVALIOHandler

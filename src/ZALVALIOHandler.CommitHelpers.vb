@@ -2,11 +2,8 @@ Option Strict Off
 Option Explicit On
 Imports EarthSoft.Common
 Imports EarthSoft.Common.Data
-Imports EarthSoft.Common.Windows
 Imports EarthSoft.EDP
-Imports EarthSoft.EDP.Windows
 Imports Microsoft.VisualBasic.FileIO
-Imports Infragistics.Win.UltraWinStatusBar
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

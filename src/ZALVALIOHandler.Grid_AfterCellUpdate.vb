@@ -1,19 +1,10 @@
 Imports EarthSoft.EDP
-Imports EarthSoft.Common.Extensions
-Imports EarthSoft.EDP.Utilities
 Imports System.Drawing
-Imports Infragistics.Win.UltraWinGrid
-Imports Infragistics.Win
 Imports EarthSoft.Common
-Imports System.Windows.Forms
-Imports Infragistics.Win.UltraWinToolbars
-Imports Infragistics.Win.UltraWinTree
 Imports log4net
-Imports EarthSoft.EDP.Windows.Forms
 Imports System
 Imports System.Text.RegularExpressions.Regex
 Imports Microsoft.VisualBasic.FileIO
-
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

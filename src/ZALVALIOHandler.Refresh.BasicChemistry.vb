@@ -1,8 +1,6 @@
-Imports EarthSoft.Common.ExceptionTools
 Imports EarthSoft.EDP
 Imports Microsoft.VisualBasic
 Imports log4net
-Imports Infragistics.Win.UltraWinGrid
 
 Partial Public Class ZALVALIOHandler
     Inherits EarthSoft.EDP.EddCustomHandler

@@ -1,12 +1,5 @@
 Imports System.Data.SqlClient
 
-Imports EarthSoft.EDP.EDDFormat
-
-Imports ZALVALIO.SharedModule
-Imports EarthSoft.Application.DataAccessLayer.WinApplication
-Imports EarthSoft.Application
-Imports EarthSoft.Common.Binding
-
 Partial Public Class ZALVALIOHandler
   Inherits EarthSoft.EDP.EddCustomHandler
 

@@ -1,8 +1,6 @@
 Imports System.Data.SqlClient
 Imports EarthSoft.Common
 Imports EarthSoft.EDP
-Imports Infragistics.Win
-Imports Infragistics.Win.UltraWinGrid
 
 Partial Public Class ZALVALIOHandler
     Inherits EarthSoft.EDP.EddCustomHandler

@@ -1,12 +1,4 @@
 Imports EarthSoft.EDP
-Imports EarthSoft.EDP.SystemTables
-Imports EarthSoft.Common.ErrorHandling
-Imports EarthSoft.Common.Configuration
-Imports EarthSoft.Common.Formats.Delimited
-Imports EarthSoft.Common.Excel
-Imports EarthSoft.Common.XmlTransform
-Imports EarthSoft.Common.Formats.CSV
-Imports Infragistics.Win.UltraWinGrid
 Imports System.Drawing
 Imports System.Drawing.Printing
 

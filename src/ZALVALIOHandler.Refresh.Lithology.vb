@@ -1,14 +1,4 @@
 Imports EarthSoft.EDP
-Imports Infragistics.Win.UltraWinGrid
-Imports Infragistics.Win.UltraWinGrid.Layout
-Imports EarthSoft.Common.Util
-Imports EarthSoft.Common.Security
-Imports EarthSoft.Common.DateFunctions
-Imports EarthSoft.Common.Network
-Imports EarthSoft.Common.DBUtils
-Imports EarthSoft.EDP.InterfaceManager.XMLManager
-Imports LogAccess = EDPLog.Log
-Imports EDPInterfaceTypes = EarthSoft.EDP.InterfaceManager.InterfaceTypes
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

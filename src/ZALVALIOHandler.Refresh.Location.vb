@@ -1,9 +1,4 @@
 Option Strict Off
-Imports System.Windows.Forms
-Imports Infragistics.Win.UltraWinStatusBar
-Imports Infragistics.Win.UltraWinGrid
-Imports Earthsoft.EDP.EarthSoftGlobal
-
 
 Partial Public Class ZALVALIOHandler
   Inherits EarthSoft.EDP.EddCustomHandler

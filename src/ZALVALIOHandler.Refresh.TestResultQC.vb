@@ -1,13 +1,7 @@
 Imports System.Resources
 Imports System.Resources.ResourceManager
 
-Imports EarthSoft.EDP.HandlerSupport.ReferenceLoader
-Imports EarthSoft.EDP.HandlerSupport
-Imports Infragistics.Win.UltraWinGrid
 Imports EarthSoft.EDP
-Imports ZALVALIO.QCBuilderUI
-Imports ZALVALIO.CBS
-Imports Infragistics.Win.UltraWinStatusBar
 
 Partial Public Class ZALVALIOHandler
     Inherits EarthSoft.EDP.EddCustomHandler

@@ -1,10 +1,7 @@
 Imports System
 Imports System.Data
 Imports EarthSoft.Common
-Imports EarthSoft.Common.Collections
 Imports EarthSoft.EDP
-Imports EarthSoft.Common.MetaCoder
-Imports EarthSoft.Common.Transfer
 
 Partial Public Class ZALVALIOHandler
   Inherits EarthSoft.EDP.EddCustomHandler

@@ -1,9 +1,5 @@
 Imports EarthSoft.Common
 Imports EarthSoft.EDP
-Imports EarthSoft.Utils
-Imports Infragistics.Win
-Imports Infragistics.Win.UltraWinGrid
-Imports Infragistics.Win.UltraWinStatusBar
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

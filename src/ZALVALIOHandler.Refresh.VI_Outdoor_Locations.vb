@@ -1,10 +1,6 @@
 Imports EarthSoft.Common
-Imports EarthSoft.Common.UI
-Imports EarthSoft.Common.ExtensionMethods
 Imports EarthSoft.EDP
-Imports Infragistics.Win.UltraWinGrid
 Imports System.Data.OleDb
-Imports EarthSoft.Common.Extensions
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

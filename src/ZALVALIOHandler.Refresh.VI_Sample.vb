@@ -1,6 +1,4 @@
 Imports EarthSoft.EDP
-Imports Infragistics.Win.UltraWinGrid
-Imports Infragistics.Win
 Imports EarthSoft.Common
 
 Partial Public Class ZALVALIOHandler

@@ -1,17 +1,5 @@
-Imports Infragistics.Win.UltraWinGrid
-Imports Infragistics.Win.UltraWinStatusBar
-Imports Infragistics.Win
 Imports log4net
-Imports EarthSoft.EDP.EDPObjects
-Imports EarthSoft.EDP.ComponentModel
-Imports EarthSoft.EDP.ClientServices
 Imports EarthSoft.EDP
-Imports EarthSoft.Common.ExtensionMethods
-Imports EarthSoft.Common.Collections
-Imports EarthSoft.EDP.ApplicationExtensions
-Imports EarthSoft.EDP.Forms
-Imports EarthSoft.EDP.Forms.UltraWinGridExtensions
-Imports Infragistics.Shared
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

@@ -3,12 +3,6 @@ Option Explicit On
 
 Imports EarthSoft.EDP
 Imports EarthSoft.Common
-Imports EarthSoft.Common.MiscFunctions
-Imports EarthSoft.Common.Os
-Imports EarthSoft.Common.DebugTools
-Imports EarthSoft.COM.IConversion
-Imports EarthSoft.Common.ErrorFormAccess
-Imports System.Windows.Forms
 
 Partial Public Class ZALVALIOHandler
 	Inherits EarthSoft.EDP.EddCustomHandler

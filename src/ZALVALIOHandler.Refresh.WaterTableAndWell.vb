@@ -1,10 +1,6 @@
-Imports System.Windows.Forms
 Imports EarthSoft.Common
-Imports EarthSoft.Common.Util
 Imports EarthSoft.EDP
-Imports Infragistics.Win.UltraWinGrid
 Imports log4net
-Imports EarthSoft.EDP.Util.FieldFillInExpressionBuilder
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler

@@ -1,8 +1,5 @@
 Imports EarthSoft.Common
-Imports EarthSoft.Common.ExtensionMethods
 Imports EarthSoft.EDP
-Imports EarthSoft.EDP.DataManagement
-Imports EarthSoft.EDP.Utility
 Imports EarthSoft.EDP.Checks
 Imports log4net
 
