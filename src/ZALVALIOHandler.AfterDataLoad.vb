@@ -6,16 +6,6 @@ Imports EarthSoft.Common
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler
 
-#Region "Class Variables"
-
-    'VI Tables
-
-#End Region
-
-#Region "Constants"
-    'This will be used to associate from the TestResult table into the TestResultQC table.
-#End Region
-
 #Region "Event Handlers"
 
     ''' <summary>

@@ -120,7 +120,6 @@ Partial Public Class ZALVALIOHandler
                 If Me._formatDefinition.package.Connection Is Nothing Then
                     AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR25)
                 Else
-                    '10405
                     Dim dRows As DataRow() = CType(Me._formatDefinition.package, DataSet).Tables("dt_location").Select(String.Format("facility_id={0} and sys_loc_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, sys_loc_code.Replace("'", "''")))
 
                     ' After the file, the lookup order is the package's dt_location for this
@@ -143,7 +142,6 @@ Partial Public Class ZALVALIOHandler
                             RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR25)
                         End If
                     Else
-                        '10405
                         RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR25)
                     End If
                 End If
@@ -170,7 +168,6 @@ Partial Public Class ZALVALIOHandler
                 If Me._formatDefinition.package.Connection Is Nothing Then
                     AddError(e.Row, e.Row.Table.Columns("building_code"), EarthSoft.EDP.EddErrors.ERR26)
                 Else
-                    '10405
                     Dim dRows As DataRow() = CType(Me._formatDefinition.package, DataSet).Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, bldg_code.Replace("'", "''")))
 
                     If dRows.Length = 0 Then
@@ -189,7 +186,6 @@ Partial Public Class ZALVALIOHandler
                             RemoveError(e.Row, e.Row.Table.Columns("building_code"), EarthSoft.EDP.EddErrors.ERR26)
                         End If
                     Else
-                        '10405
                         RemoveError(e.Row, e.Row.Table.Columns("building_code"), EarthSoft.EDP.EddErrors.ERR26)
                     End If
                 End If
@@ -218,7 +214,6 @@ Partial Public Class ZALVALIOHandler
                 If Me._formatDefinition.package.Connection Is Nothing Then
                     AddError(e.Row, e.Row.Table.Columns("building_code"), EarthSoft.EDP.EddErrors.ERR236)
                 Else
-                    '10405
                     Dim dRows As DataRow() = CType(Me._formatDefinition.package, DataSet).Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}' and subfacility_type<>'BUILDING'", Me._formatDefinition.package.Connection.FacilityId, bldg_code.Replace("'", "''")))
 
                     If dRows.Length = 0 Then

@@ -6,7 +6,6 @@ Partial Public Class ZALVALIOHandler
 
     'Added for HREQUIPMENT
 
-#Region "And Error Checks"
     ''' <summary>
     ''' Looks for the code in four places, cheapest first: codes already confirmed, non-comment rows
     ''' of parentTable, the package's dt_subfacility rows for the current facility, and a database
@@ -338,7 +337,6 @@ Partial Public Class ZALVALIOHandler
         Try
             Dim syslocv As String = row("sys_loc_code").ToString
             If row.Table.TableName = "VI_Locations_v5" Then
-                '5109  1/23/2018
                 If Not row.IsNull("sys_loc_code") AndAlso Location.Select(String.Format("sys_loc_code='{0}'", row("sys_loc_code").ToString.Replace("'", "''"))).Length = 1 Then
                     AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.HREMA_sys_loc_code)
                 Else
@@ -358,7 +356,6 @@ Partial Public Class ZALVALIOHandler
         End Try
         row = Nothing
     End Sub
-    '4912
     Friend Sub ERR158(ByVal e As DataColumnChangeEventArgs)
         ' passed records a confirmation from the package's dt_subfacility table, the dbSysLocCodes
         ' cache or a database lookup. With no connection it stays False, and the result rests on
@@ -413,8 +410,6 @@ Partial Public Class ZALVALIOHandler
         End Try
         row = Nothing
     End Sub
-#End Region
-#Region "AH And Error Checks"
     'no well with staus active check
 
     Private Sub ERR58(ByVal e As DataColumnChangeEventArgs)
@@ -645,7 +640,5 @@ Partial Public Class ZALVALIOHandler
         End If
         row = Nothing
     End Sub
-
-#End Region
 
 End Class

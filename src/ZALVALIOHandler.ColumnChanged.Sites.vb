@@ -6,11 +6,6 @@ Partial Public Class ZALVALIOHandler
 
     Inherits EddCustomHandler
 
-#Region "Table Caches"
-
-#End Region
-
-
 #Region "ColumnChanged Calls"
 
     Private Sub DrillActivity_ColumnChanged(sender As Object, e As DataColumnChangeEventArgs)

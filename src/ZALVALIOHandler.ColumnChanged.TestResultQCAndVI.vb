@@ -5,13 +5,6 @@ Imports EarthSoft.EDP
 Partial Public Class ZALVALIOHandler
 	Inherits EddCustomHandler
 
-#Region "ColumnChanged"
-#Region "Populate Columns Routines"
-
-#End Region
-
-#End Region
-
 #Region "ColumnChanged Event"
 	Private Sub TestResultQC_ColumnChanged(ByVal sender As Object, ByVal e As DataColumnChangeEventArgs)
 		' The column name is lowercased before matching, so every Case label must be written in

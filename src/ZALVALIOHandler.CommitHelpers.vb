@@ -8,7 +8,7 @@ Imports Microsoft.VisualBasic.FileIO
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler
 
-#Region "FIX FOR EDD LOAD"
+#Region "Table Cleared"
 
     ''' <summary>
     ''' Replays the loc_type checks for every row of both location tables, passing the current value
@@ -828,7 +828,7 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
 
 #End Region
 
-#Region "ClassedData"
+#Region "Bounding Boxes"
 
     Private Class BoundingBox
 

@@ -3,9 +3,6 @@ Option Strict Off
 Partial Public Class ZALVALIOHandler
   Inherits EarthSoft.EDP.EddCustomHandler
 
-#Region "Form Level Variables"
-#End Region
-
 #Region "Form Events"
 
   ''' <summary>

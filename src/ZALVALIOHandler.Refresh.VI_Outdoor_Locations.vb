@@ -4,9 +4,6 @@ Imports System.Data.OleDb
 
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler
-#Region "Tables"
-#End Region
-
 #Region "Form Rules"
 #Region "Locations"
     Private Sub VI_Outdoor_Locations_Refresh(ByVal sender As Object, ByVal e As Object, ByVal edp As Object)

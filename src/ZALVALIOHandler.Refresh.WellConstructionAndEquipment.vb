@@ -3,7 +3,7 @@ Imports EarthSoft.EDP
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler
 
-#Region " BFHR Validate "
+#Region " WellConstruction "
 
 #Region " Validate 6 NYCRR Part 360 & CCR Part 257 Well Construction "
     ''' <summary>
@@ -34,7 +34,7 @@ Partial Public Class ZALVALIOHandler
 
 #End Region
 
-#Region " BFKP Validate "
+#Region " Equipment "
     Private Sub Equipment_Refresh(sender As Object, e As Object, edp As Object)
         Select Case e.Cell.Column.Key.ToLower
             ' The next line also belongs to this Case, so a status change re-checks both columns.
@@ -46,7 +46,7 @@ Partial Public Class ZALVALIOHandler
     End Sub
 #End Region
 
-#Region " BFKR Validation "
+#Region " EquipmentParameter "
     Private Sub EquipmentParameter_Refresh(sender As Object, e As Object, edp As Object)
         Select Case e.Cell.Column.Key.ToLower
             Case "equipment_code" : edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sys_loc_code"))
@@ -55,7 +55,7 @@ Partial Public Class ZALVALIOHandler
     End Sub
 #End Region
 
-#Region " BFKX Validation "
+#Region " EquipmentLocations "
     Private Sub EquipmentLocations_Refresh(sender As Object, e As Object, edp As Object)
         Select Case e.Cell.Column.Key.ToLower
             Case "equipment_code" : edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sys_loc_code"))
