@@ -145,8 +145,8 @@ Partial Public Class ZALVALIOHandler : Inherits EddCustomHandler
             AddHandler DataProvider.RowDeleted, AddressOf DRP_CrossCheck
 
             '~~> Relationships
-            Smp_TrsQc = CType(TestResultQC, EddTable).ParentRelations("FK_TestResultQC_Sample")
-            VI_Smp_TrsQC = CType(VI_TestResultsQC, EddTable).ParentRelations("FK_VI_TestResultsQC_VI_Samples")
+            Sample_TestResultQC = CType(TestResultQC, EddTable).ParentRelations("FK_TestResultQC_Sample")
+            VISample_VITestResultsQC = CType(VI_TestResultsQC, EddTable).ParentRelations("FK_VI_TestResultsQC_VI_Samples")
 
             Well_Location = Well.ParentRelations("FK_Location_Well")
             Well_WellConstruction = WellConstruction.ParentRelations("FK_Well_WellConstruction")

@@ -48,14 +48,13 @@ Partial Public Class ZALVALIOHandler
     ''' <param name="e">row being checked</param>
     ''' <remarks></remarks>
     Friend Sub ERR07(e As System.Data.DataColumnChangeEventArgs)
-        ' matrix07 is matched against sample_type_code and type07 against sample_matrix_code.
         ' Codes are compared in upper case.
-        Static matrix07 As List(Of String) = New List(Of String)(New String() {"TB", "EB", "FB"})
-        Static type07 As List(Of String) = New List(Of String)(New String() {"WG", "WP", "WS", "SE", "SO"})
+        Static blankSampleTypes As List(Of String) = New List(Of String)(New String() {"TB", "EB", "FB"})
+        Static matrixCodes As List(Of String) = New List(Of String)(New String() {"WG", "WP", "WS", "SE", "SO"})
         With e.Row
             ' A blank TB, EB or FB sample type with a WG, WP, WS, SE or SO matrix is the
             ' disallowed combination.
-            If matrix07.Contains(.Item("sample_type_code").ToString.ToUpper) AndAlso type07.Contains(.Item("sample_matrix_code").ToString.ToUpper) Then
+            If blankSampleTypes.Contains(.Item("sample_type_code").ToString.ToUpper) AndAlso matrixCodes.Contains(.Item("sample_matrix_code").ToString.ToUpper) Then
                 AddError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.Err32)
             Else
                 RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.Err32)
@@ -364,11 +363,11 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, EddErrors.Err04)
         Else
             ' A null first column or a comment row is exempt. Otherwise at least one child row
-            ' through Smp_TrsQc is required.
+            ' through Sample_TestResultQC is required.
             If e.Row.IsNull(0) OrElse IsCommentRow(e.Row) Then
                 RemoveError(e.Row, EddErrors.Err04)
             Else
-                Dim QCRows() As DataRow = Smp_TrsQc.GetChildRows(e.Row)
+                Dim QCRows() As DataRow = Sample_TestResultQC.GetChildRows(e.Row)
                 If QCRows.Length > 0 Then
                     RemoveError(e.Row, EddErrors.Err04)
                 Else
@@ -578,7 +577,7 @@ Partial Public Class ZALVALIOHandler
     Private VI_Building_Inspection As DataTable
     Private VI_Sample As DataTable
     Private BasicChemistry As EarthSoft.EDP.EddTable
-    Private Smp_TrsQc As EddRelation
+    Private Sample_TestResultQC As EddRelation
     ''' <summary>
     ''' Parent sample row cached between calls to ERR08_09_10.
     ''' </summary>

@@ -84,11 +84,11 @@ Partial Public Class ZALVALIOHandler
                     Return
                 End If
             End If
-            ' _dbLocations keeps misses as well as hits for the life of the handler. A location
+            ' dbLocationLookups keeps misses as well as hits for the life of the handler. A location
             ' that failed once keeps failing here even if it is added to the database later. A
             ' match in the file's Location table is checked first and still overrides it.
-            If _dbLocations.ContainsKey(sysLocCode) Then
-                If _dbLocations(sysLocCode) Then
+            If dbLocationLookups.ContainsKey(sysLocCode) Then
+                If dbLocationLookups(sysLocCode) Then
                     RemoveError(e.Row, e.Column, EddErrors.NO_LOCATION_DB)
                 Else
                     AddError(e.Row, e.Column, EddErrors.NO_LOCATION_DB)
@@ -99,10 +99,10 @@ Partial Public Class ZALVALIOHandler
             Dim count As Object = Connection.ExecuteScalar(sql)
             If count IsNot Nothing AndAlso CInt(count) > 0 Then
                 RemoveError(e.Row, e.Column, EddErrors.NO_LOCATION_DB)
-                _dbLocations.Add(sysLocCode, True)
+                dbLocationLookups.Add(sysLocCode, True)
             Else
                 AddError(e.Row, e.Column, EddErrors.NO_LOCATION_DB)
-                _dbLocations.Add(sysLocCode, False)
+                dbLocationLookups.Add(sysLocCode, False)
             End If
         Else
             RemoveError(e.Row, e.Column, EddErrors.NO_LOCATION_DB)
@@ -111,7 +111,7 @@ Partial Public Class ZALVALIOHandler
     End Sub
 
     ''' <summary>
-    ''' Same order as ERR190: the file's Equipment table first, then the _dbEquipment cache of hits
+    ''' Same order as ERR190: the file's Equipment table first, then the dbEquipmentLookups cache of hits
     ''' and misses, then one count query per code not seen before.
     ''' </summary>
     Private Sub ERR191(ByVal e As DataColumnChangeEventArgs)
@@ -126,8 +126,8 @@ Partial Public Class ZALVALIOHandler
                     Return
                 End If
             End If
-            If _dbEquipment.ContainsKey(equipmentCode) Then
-                If _dbEquipment(equipmentCode) Then
+            If dbEquipmentLookups.ContainsKey(equipmentCode) Then
+                If dbEquipmentLookups(equipmentCode) Then
                     RemoveError(e.Row, e.Column, EddErrors.NO_EQUIPMENT_DB)
                 Else
                     AddError(e.Row, e.Column, EddErrors.NO_EQUIPMENT_DB)
@@ -138,10 +138,10 @@ Partial Public Class ZALVALIOHandler
             Dim count As Object = Connection.ExecuteScalar(sql)
             If count IsNot Nothing AndAlso CInt(count) > 0 Then
                 RemoveError(e.Row, e.Column, EddErrors.NO_EQUIPMENT_DB)
-                _dbEquipment.Add(equipmentCode, True)
+                dbEquipmentLookups.Add(equipmentCode, True)
             Else
                 AddError(e.Row, e.Column, EddErrors.NO_EQUIPMENT_DB)
-                _dbEquipment.Add(equipmentCode, False)
+                dbEquipmentLookups.Add(equipmentCode, False)
             End If
         Else
             RemoveError(e.Row, e.Column, EddErrors.NO_EQUIPMENT_DB)
@@ -303,7 +303,7 @@ Partial Public Class ZALVALIOHandler
     ''HREMA
     Friend Sub ERR152(ByVal e As DataColumnChangeEventArgs)
         ' A loc_type equal to any of these values raises the error.
-        Dim hydCodes As List(Of String) = New List(Of String) From {
+        Dim viLocTypes As List(Of String) = New List(Of String) From {
             "BASEMENT",
             "CRAWLSPACE",
             "FIRST FLOOR",
@@ -318,7 +318,7 @@ Partial Public Class ZALVALIOHandler
         row = e.Row
 
         ' List.Contains compares case-sensitively, so "Indoor" passes while "INDOOR" is flagged.
-        If Not row.IsNull("loc_type") AndAlso hydCodes.Contains(row("loc_type").ToString) Then
+        If Not row.IsNull("loc_type") AndAlso viLocTypes.Contains(row("loc_type").ToString) Then
             AddError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.HREMA_loc_type)
         Else
             RemoveError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.HREMA_loc_type)
@@ -335,7 +335,7 @@ Partial Public Class ZALVALIOHandler
         Dim row As DataRow
         row = e.Row
         Try
-            Dim syslocv As String = row("sys_loc_code").ToString
+            Dim sysLocCode As String = row("sys_loc_code").ToString
             If row.Table.TableName = "VI_Locations_v5" Then
                 If Not row.IsNull("sys_loc_code") AndAlso Location.Select(String.Format("sys_loc_code='{0}'", row("sys_loc_code").ToString.Replace("'", "''"))).Length = 1 Then
                     AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.HREMA_sys_loc_code)
@@ -345,10 +345,10 @@ Partial Public Class ZALVALIOHandler
             Else
                 'Note that this section addresses a special case in which the user updates the VI tab but neglects to change the corresponding locations
                 'This is done after the autocopy on the EDD has been executed so this case is handled manually
-                If Not row.IsNull("sys_loc_code") AndAlso Location.Rows.Find(syslocv) IsNot Nothing Then
-                    Dim vir = Location.Rows.Find(syslocv)
-                    Dim vice As DataColumnChangeEventArgs = New DataColumnChangeEventArgs(vir, Location.Columns("sys_loc_code"), vir("sys_loc_code"))
-                    ERR152vi(vice)
+                If Not row.IsNull("sys_loc_code") AndAlso Location.Rows.Find(sysLocCode) IsNot Nothing Then
+                    Dim locationRow = Location.Rows.Find(sysLocCode)
+                    Dim locationChange As DataColumnChangeEventArgs = New DataColumnChangeEventArgs(locationRow, Location.Columns("sys_loc_code"), locationRow("sys_loc_code"))
+                    ERR152vi(locationChange)
                 End If
             End If
         Catch ex As Exception
@@ -363,25 +363,25 @@ Partial Public Class ZALVALIOHandler
         Dim row As DataRow = e.Row
         Try
             If Not row.IsNull("subfacility_code") Then
-                Dim subcode = row("subfacility_code")
-                Dim SubRow = Location.Rows.Find(subcode)
-                Dim rowcon = Location.Rows.Contains(subcode)
+                Dim subfacilityCode = row("subfacility_code")
+                Dim locationRow = Location.Rows.Find(subfacilityCode)
+                Dim isLocationKey = Location.Rows.Contains(subfacilityCode)
                 Dim passed As Boolean = False
 
-                If SubRow IsNot Nothing Then
+                If locationRow IsNot Nothing Then
                     RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.NO_SUBLOC_DB)
                 End If
                 If _formatDefinition.package.Connection IsNot Nothing Then
-                    If _formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, subcode.Replace("'", "''"))).Length = 0 Then
-                        If Not dbSysLocCodes.Contains(subcode) Then
-                            Dim test = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, subcode.Replace("'", "''")))
+                    If _formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, subfacilityCode.Replace("'", "''"))).Length = 0 Then
+                        If Not dbSysLocCodes.Contains(subfacilityCode) Then
+                            Dim dbSysLocCode = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, subfacilityCode.Replace("'", "''")))
 
-                            If test Is Nothing Then
+                            If dbSysLocCode Is Nothing Then
                                 AddError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.NO_SUBLOC_DB)
                             Else
                                 ' Only confirmed codes are cached; a miss is queried again on the
                                 ' next row.
-                                dbSysLocCodes.Add(subcode)
+                                dbSysLocCodes.Add(subfacilityCode)
                                 passed = True
                                 RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.NO_SUBLOC_DB)
                             End If
@@ -397,7 +397,7 @@ Partial Public Class ZALVALIOHandler
 
                 ' This final step overrides whatever the branches above set. The error stands only
                 ' when the code is neither a key of Location nor confirmed above.
-                If Not rowcon And Not passed Then
+                If Not isLocationKey And Not passed Then
                     AddError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.NO_SUBLOC_DB)
                 Else
                     RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.NO_SUBLOC_DB)

@@ -454,9 +454,9 @@ Partial Public Class ZALVALIOHandler
             If dbSubfacilities.Contains(parentSubfacilityCode) Then
                 RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EarthSoft.EDP.EddErrors.ERR121)
             Else
-                Dim count As Object = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select subfacility_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, parentSubfacilityCode.Replace("'", "''")))
+                Dim foundCode As Object = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select subfacility_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, parentSubfacilityCode.Replace("'", "''")))
                 ' A Nothing result means no dt_subfacility row matched this facility and code.
-                If count Is Nothing Then
+                If foundCode Is Nothing Then
                     AddError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EarthSoft.EDP.EddErrors.ERR121)
                 Else
                     dbSubfacilities.Add(parentSubfacilityCode)

@@ -11,7 +11,7 @@ Partial Public Class ZALVALIOHandler
         Dim columnCountyCode As String = "county"
         Dim columnStateCode As String = "state"
         Dim dtCounty As DataTable
-        Dim rowsDCR As DataRow()
+        Dim countyRows As DataRow()
 
         If _formatDefinition.package.Tables.Contains("rt_county") Then
             ' Runs only when rt_county exists and both codes are filled. Only the first matching
@@ -20,9 +20,9 @@ Partial Public Class ZALVALIOHandler
                 dtCounty = _formatDefinition.package.Tables("rt_county")
                 ' Single quotes are doubled so the code is a valid literal in the Select filter,
                 ' e.g. A'1 becomes 'A''1'.
-                rowsDCR = dtCounty.Select(String.Format("county_code='{0}'", row(columnCountyCode).ToString().Replace("'", "''")))
-                If rowsDCR.Length > 0 Then
-                    If row.Item(columnStateCode) <> rowsDCR(0)("state_code") Then
+                countyRows = dtCounty.Select(String.Format("county_code='{0}'", row(columnCountyCode).ToString().Replace("'", "''")))
+                If countyRows.Length > 0 Then
+                    If row.Item(columnStateCode) <> countyRows(0)("state_code") Then
                         AddError(e.Row, e.Row.Table.Columns(columnStateCode), SC.State_County_Mismatch)
                     Else
                         RemoveError(e.Row, e.Row.Table.Columns(columnStateCode), SC.State_County_Mismatch)
@@ -147,7 +147,7 @@ Partial Public Class ZALVALIOHandler
         Try
             Dim latitude As Decimal
             Dim longitude As Decimal
-            Dim locIDDecimalLength As Integer = 0
+            Dim decimalLength As Integer = 0
             ' Both coordinates must be filled and must parse, and the row must not be a comment.
             ' Otherwise nothing is added or removed, so earlier precision errors stay on the row.
             If Not row.IsNull("latitude") AndAlso Not row.IsNull("longitude") AndAlso Decimal.TryParse(row.Item("latitude").ToString, latitude) AndAlso Decimal.TryParse(row.Item("longitude").ToString, longitude) AndAlso Not IsCommentRow(e.Row) Then
@@ -159,13 +159,13 @@ Partial Public Class ZALVALIOHandler
                     ' zeros from the text, so "41.100000" counts as six decimals. The value is
                     ' written with a point whatever the culture, and a whole number counts as the
                     ' point alone, length 1, which is below the minimum.
-                    latitude = CDec(row("Latitude").ToString) : locIDDecimalLength = (latitude.ToString(CultureInfo.InvariantCulture) & ".").Split("."c)(1).Length + 1
-                    If locIDDecimalLength > 6 Then
+                    latitude = CDec(row("Latitude").ToString) : decimalLength = (latitude.ToString(CultureInfo.InvariantCulture) & ".").Split("."c)(1).Length + 1
+                    If decimalLength > 6 Then
                         RemoveError(e.Row, row.Table.Columns("Latitude"), SC.Lat_Long_Min_Precision)
                     Else
                         AddError(e.Row, row.Table.Columns("Latitude"), SC.Lat_Long_Min_Precision)
                     End If
-                    If locIDDecimalLength > 9 Then
+                    If decimalLength > 9 Then
 
                         AddError(e.Row, row.Table.Columns("Latitude"), SC.Lat_Long_Max_Precision)
                     Else
@@ -177,14 +177,14 @@ Partial Public Class ZALVALIOHandler
                 End If
 
                 If Not row.IsNull("longitude") AndAlso Decimal.TryParse(row.Item("longitude").ToString, longitude) Then
-                    longitude = CDec(row("Longitude").ToString) : locIDDecimalLength = (longitude.ToString(CultureInfo.InvariantCulture) & ".").Split("."c)(1).Length + 1
-                    If locIDDecimalLength > 6 Then
+                    longitude = CDec(row("Longitude").ToString) : decimalLength = (longitude.ToString(CultureInfo.InvariantCulture) & ".").Split("."c)(1).Length + 1
+                    If decimalLength > 6 Then
                         RemoveError(e.Row, row.Table.Columns("Longitude"), SC.Lat_Long_Min_Precision)
 
                     Else
                         AddError(e.Row, row.Table.Columns("Longitude"), SC.Lat_Long_Min_Precision)
                     End If
-                    If locIDDecimalLength > 9 Then
+                    If decimalLength > 9 Then
 
                         AddError(e.Row, row.Table.Columns("Longitude"), SC.Lat_Long_Max_Precision)
                     Else

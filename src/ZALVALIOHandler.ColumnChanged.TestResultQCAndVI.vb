@@ -12,7 +12,7 @@ Partial Public Class ZALVALIOHandler
 		Select Case e.Column.ColumnName.ToLower
 			' The same rule, ERR107, is checked against TestResultQC here and against VI_Sample
 			' for sample_date.
-			Case "analysis_date" : Call ERR08_09_10(e, e.Column.ColumnName, Smp_TrsQc) : Call ERR41(e, Smp_TrsQc) : Call ERR107(e, TestResultQC)
+			Case "analysis_date" : Call ERR08_09_10(e, e.Column.ColumnName, Sample_TestResultQC) : Call ERR41(e, Sample_TestResultQC) : Call ERR107(e, TestResultQC)
 			Case "analysis_location", "lab_name_code", "qc_level", "lab_sample_id", "dilution_factor" : Call ERR25(e)
 			Case "cas_rn" : Call PopulateChemicalName(e) : Call ERR14(e)
 			Case "chemical_name" : Call PopulateCasRn(e)
@@ -26,10 +26,10 @@ Partial Public Class ZALVALIOHandler
 			Case "lab_anl_method_name" : Call ERR14(e)
 			Case "lab_qualifiers" : Call ERR73(e) : Call ERR74(e) : Call ERR86(e) : Call ERR88(e) : Call ERR89(e) : Call ERR90(e) : Call ERR91(e) : Call ERR91A(e) : Call ERR95(e)
 			Case "lab_matrix_code" : Call ERR25(e) : Call ERR63(e)
-			Case "leachate_date" : Call ERR08_09_10(e, e.Column.ColumnName, Smp_TrsQc) : Call ERR68(e)
+			Case "leachate_date" : Call ERR08_09_10(e, e.Column.ColumnName, Sample_TestResultQC) : Call ERR68(e)
 			Case "leachate_method" : Call ERR68(e)
 			Case "method_detection_limit", "quantitation_limit" : Call ERR02(e) : Call ERR44(e)
-			Case "prep_date" : Call ERR41(e, Smp_TrsQc) : Call ERR53(e)
+			Case "prep_date" : Call ERR41(e, Sample_TestResultQC) : Call ERR53(e)
 			Case "prep_method" : Call ERR53(e)
 			Case "result_unit" : Call ERR13(e) : Call ERR83a(e)
 			Case "result_value" : Call ERR13(e) : Call ERR26(e) : Call ERR42(e) : Call ERR95(e)

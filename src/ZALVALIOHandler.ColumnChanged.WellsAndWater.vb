@@ -60,8 +60,8 @@ Partial Public Class ZALVALIOHandler
             Case "analysis_date"
                 ' The column name and the sample relation are passed in so the date checks can
                 ' compare this row with its related sample.
-                ERR08_09_10(e, e.Column.ColumnName, VI_Smp_TrsQC)
-                ERR41(e, VI_Smp_TrsQC)
+                ERR08_09_10(e, e.Column.ColumnName, VISample_VITestResultsQC)
+                ERR41(e, VISample_VITestResultsQC)
                 ERR107(e, VI_TestResultsQC)
             Case "analysis_location", "lab_name_code", "qc_level", "lab_sample_id", "lab_matrix_code", "dilution_factor"
                 'Check lookups.
@@ -175,7 +175,7 @@ Partial Public Class ZALVALIOHandler
                 'Requires detect_flag.
                 ERR44(e)
             Case "prep_date"
-                ERR41(e, VI_Smp_TrsQC)
+                ERR41(e, VISample_VITestResultsQC)
                 'Required when detect flag = R
                 ERR53(e)
             Case "prep_method"
@@ -679,24 +679,24 @@ Partial Public Class ZALVALIOHandler
         ' changing the coordinate system.
         If Not dr.IsNull("latitude") AndAlso Not dr.IsNull("longitude") _
             AndAlso dr("coord_sys_desc").ToString.ToUpper = "LAT LONG" AndAlso Double.TryParse(dr("latitude").ToString, lat) AndAlso Double.TryParse(dr("longitude").ToString, longitude) Then
-            ' Despite its name, inRange ends True only when the point lies outside every bounding
-            ' box. The first box that contains the point sets it False and stops the loop.
-            Dim inRange As Boolean = False
+            ' outOfRange ends True only when the point lies outside every bounding box. The first
+            ' box that contains the point sets it False and stops the loop.
+            Dim outOfRange As Boolean = False
             ' A point at exactly 0,0 skips the box test, so it is never flagged as out of range.
             If lat <> 0.0 OrElse longitude <> 0.0 Then
                 For Each bounds As BoundingBox In CoordBounds
                     If lat < bounds.lat_min OrElse lat > bounds.lat_max OrElse longitude < bounds.long_min _
                             OrElse longitude > bounds.long_max Then
-                        inRange = True
+                        outOfRange = True
                     Else
-                        inRange = False
+                        outOfRange = False
                         Exit For
                     End If
                 Next
             End If
             ' Both columns are flagged or cleared together because either value can place the
             ' point outside the boxes.
-            If inRange = True Then
+            If outOfRange = True Then
                 AddError(e.Row, e.Row.Table.Columns("latitude"), EddErrors.NotInRef)
                 AddError(e.Row, e.Row.Table.Columns("longitude"), EddErrors.NotInRef)
             Else

@@ -37,7 +37,7 @@ Partial Public Class ZALVALIOHandler
 
 #End Region
 
-    Private _cachedIndex As Integer
+    Private _cachedTestId As Integer
     Private _alternateKey As TestAlternateKey
     ''' <summary>
     ''' Returns the test_id of the batch dt_test row that matches the sample and test alternate key,
@@ -65,7 +65,7 @@ Partial Public Class ZALVALIOHandler
             End Select
 
             ' The lookup runs again only when the key differs from the previous call. Consecutive
-            ' rows for the same test reuse _cachedIndex without filtering dt_test again.
+            ' rows for the same test reuse _cachedTestId without filtering dt_test again.
             If _alternateKey.Equals(tmpTest) = False Then
                 _alternateKey = tmpTest
                 Dim sb As New System.Text.StringBuilder(255)
@@ -85,19 +85,19 @@ Partial Public Class ZALVALIOHandler
                 dv.RowFilter = sb.ToString
 
                 If dv.Count > 0 Then
-                    _cachedIndex = dv(0)("test_id")
+                    _cachedTestId = dv(0)("test_id")
                 Else
-                    _cachedIndex = -1
+                    _cachedTestId = -1
                 End If
                 dv.RowFilter = rowFilter
             End If
         Catch ex As Exception
             ' Any failure, such as an analysis_date that CDate cannot convert, yields -1, the same
             ' value as no matching test. The key is forgotten, so the next row is looked up afresh.
-            _cachedIndex = -1
+            _cachedTestId = -1
             _alternateKey = Nothing
         End Try
-        Return _cachedIndex
+        Return _cachedTestId
     End Function
 
     ''' <summary>
@@ -290,13 +290,13 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
     ''' </summary>
     Public Function Populate_dt_task(ByVal eddRow As DataRow) As Boolean
         If eddRow.IsNull("task_code") = False Then
-            Dim str As String = eddRow("task_code").ToString
+            Dim taskCode As String = eddRow("task_code").ToString
 
-            If (_formatDefinition.package.Tables("dt_task").Select(String.Format("facility_id={0} and task_code='{1}'", _formatDefinition.package.Connection.FacilityId, str.Replace("'", "''"))).Length > 0) Then
+            If (_formatDefinition.package.Tables("dt_task").Select(String.Format("facility_id={0} and task_code='{1}'", _formatDefinition.package.Connection.FacilityId, taskCode.Replace("'", "''"))).Length > 0) Then
                 Return False
             Else
                 Dim ds As New DataSet
-                _formatDefinition.package.Connection.Fill(ds, "dt_task", New SafeSqlString(String.Format("select task_code from dt_task where facility_id={0} and task_code='{1}'", _formatDefinition.package.Connection.FacilityId, str.Replace("'", "''"))))
+                _formatDefinition.package.Connection.Fill(ds, "dt_task", New SafeSqlString(String.Format("select task_code from dt_task where facility_id={0} and task_code='{1}'", _formatDefinition.package.Connection.FacilityId, taskCode.Replace("'", "''"))))
                 If ds.Tables("dt_task").Rows.Count > 0 Then Return False
 
             End If
@@ -516,9 +516,9 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
 
         End If
         Try
-            ' IsUpperOrLower must hold a string. The case rule is resolved once and reused for
+            ' dipOrElevationCase must hold a string. The case rule is resolved once and reused for
             ' later rows.
-            Select Case IsUpperOrLower.ToUpper()
+            Select Case dipOrElevationCase.ToUpper()
                 Case "UPPER"
                     Return dip_or_elevation.ToUpper
                 Case "LOWER"
@@ -526,20 +526,20 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
                 Case Else
                     ' After a lookup that found neither case, later values pass through unchanged
                     ' without querying again.
-                    If foundCase Then
+                    If caseLookedUp Then
                         Return dip_or_elevation
                     Else
 
                         Dim case_sensitivity As String = GetCaseSensitivity()
-                        foundCase = True
+                        caseLookedUp = True
 
                         Select Case case_sensitivity.ToUpper()
 
                             Case "UPPER"
-                                IsUpperOrLower = "UPPER"
+                                dipOrElevationCase = "UPPER"
                                 Return dip_or_elevation.ToUpper
                             Case "LOWER"
-                                IsUpperOrLower = "LOWER"
+                                dipOrElevationCase = "LOWER"
                                 Return dip_or_elevation.ToLower
                             Case Else
                                 Return dip_or_elevation
@@ -565,17 +565,17 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
         If owner IsNot Nothing Then owner = owner.Replace("'", "''")
         ' Reads the check constraint text of DT_WATER_LEVEL.DIP_OR_ELEVATION from the Oracle
         ' dictionary views, using the connection's database name as owner.
-        Dim sb As String = String.Format("select c.search_condition from all_constraints c inner join all_cons_columns cc on c.constraint_name = cc.constraint_name and c.owner = cc.owner where c.owner='{0}' and cc.table_name='DT_WATER_LEVEL' and cc.column_name='DIP_OR_ELEVATION'", owner)
+        Dim sql As String = String.Format("select c.search_condition from all_constraints c inner join all_cons_columns cc on c.constraint_name = cc.constraint_name and c.owner = cc.owner where c.owner='{0}' and cc.table_name='DT_WATER_LEVEL' and cc.column_name='DIP_OR_ELEVATION'", owner)
 
-        Dim str As Object = _formatDefinition.package.Connection.ExecuteScalar(sb)
+        Dim constraintText As Object = _formatDefinition.package.Connection.ExecuteScalar(sql)
         Dim stringOptions As String = "'dip', 'elevation'"
         'check to see if this column has a constraint
-        If TypeOf str Is String Then
+        If TypeOf constraintText Is String Then
             ' The constraint text must contain the quoted list exactly, with one space after the
             ' comma and dip first. Other spacing or order matches neither case.
-            If str.ToString().Contains(stringOptions.ToUpper()) Then
+            If constraintText.ToString().Contains(stringOptions.ToUpper()) Then
                 returnValue = "UPPER"
-            ElseIf (str.ToString().Contains(stringOptions.ToLower())) Then
+            ElseIf (constraintText.ToString().Contains(stringOptions.ToLower())) Then
                 returnValue = "LOWER"
             End If
         End If
@@ -658,11 +658,11 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
 
             If .IsNull("treatment_code") = False Then
                 Dim found As Boolean = False
-                Dim str As String = .Item("treatment_code").ToString
-                Dim drowts As DataRow() = TreatmentSystem.Select(String.Format("treatment_code='{0}'", str.Replace("'", "''")))
-                If drowts.Length > 0 Then
-                    For Each comRow As DataRow In drowts
-                        If Me.IsCommentRow(comRow) = False Then
+                Dim treatmentCode As String = .Item("treatment_code").ToString
+                Dim treatmentRows As DataRow() = TreatmentSystem.Select(String.Format("treatment_code='{0}'", treatmentCode.Replace("'", "''")))
+                If treatmentRows.Length > 0 Then
+                    For Each treatmentRow As DataRow In treatmentRows
+                        If Me.IsCommentRow(treatmentRow) = False Then
                             found = True
                             Exit For
                         End If
@@ -681,16 +681,16 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
                     Exit Sub
                 End If
 
-                If Not _formatDefinition.package.Tables("dt_treatment").Select(String.Format("facility_id={0} and treatment_code='{1}'", _formatDefinition.package.Connection.FacilityId, str.Replace("'", "''"))).Length > 0 Then
-                    If Not DbTreatmentCodes.Contains(str) Then
-                        Dim dResult As Object = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select treatment_code from dt_treatment where facility_id={0} and treatment_code='{1}'", _formatDefinition.package.Connection.FacilityId, str.Replace("'", "''")))
-                        If dResult Is Nothing Then
+                If Not _formatDefinition.package.Tables("dt_treatment").Select(String.Format("facility_id={0} and treatment_code='{1}'", _formatDefinition.package.Connection.FacilityId, treatmentCode.Replace("'", "''"))).Length > 0 Then
+                    If Not DbTreatmentCodes.Contains(treatmentCode) Then
+                        Dim dbTreatmentCode As Object = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select treatment_code from dt_treatment where facility_id={0} and treatment_code='{1}'", _formatDefinition.package.Connection.FacilityId, treatmentCode.Replace("'", "''")))
+                        If dbTreatmentCode Is Nothing Then
                             AddError(e.Row, e.Row.Table.Columns("treatment_code"), EddErrors.UniqueKeyViolation)
                         Else
                             ' A code confirmed in the database is remembered, so later rows with
                             ' it skip the query. A code that is not found is queried again each
                             ' time.
-                            DbTreatmentCodes.Add(str)
+                            DbTreatmentCodes.Add(treatmentCode)
                             RemoveError(e.Row, e.Row.Table.Columns("treatment_code"), EddErrors.UniqueKeyViolation)
                         End If
                     Else
@@ -707,17 +707,17 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
     End Sub
 
     Public Function GetCostParamCode(eddRow As DataRow, targetRow As DataRow) As String
-        Dim columname As String = "param_code"
+        Dim columnName As String = "param_code"
 
         ' When TAKs.sys_sample_code is set, the column it names replaces param_code.
         If TypeOf eddRow.Table Is EddTable Then
-            Dim trow As EddTable = CType(eddRow.Table, EddTable)
-            If trow.TAKs.sys_sample_code.Length > 0 Then
-                columname = trow.TAKs.sys_sample_code
+            Dim eddTable As EddTable = CType(eddRow.Table, EddTable)
+            If eddTable.TAKs.sys_sample_code.Length > 0 Then
+                columnName = eddTable.TAKs.sys_sample_code
             End If
         End If
 
-        Return eddRow(columname).ToString
+        Return eddRow(columnName).ToString
     End Function
 
     Public Function GetTreatmentEuid(ByVal eddRow As DataRow) As String

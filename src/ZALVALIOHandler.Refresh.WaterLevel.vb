@@ -21,20 +21,20 @@ Partial Public Class ZALVALIOHandler
 			Case "corrected_depth", "corrected_elev", "measured_depth_of_well", "lnapl_depth", "dnapl_depth"
 
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("depth_unit"))
-				' Late-bound names ignore case, so AfterCellUPdate reaches the same
+				' Late-bound names ignore case, so AfterCellUpdate reaches the same
 				' AfterCellUpdate method.
-				edp.AfterCellUPdate(sender, e.Cell.Row.Cells("measurement_method"))
+				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("measurement_method"))
 
 			Case "water_level_depth"
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("depth_unit"))
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("water_level_elev"))
-				edp.AfterCellUPdate(sender, e.Cell.Row.Cells("measurement_method"))
+				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("measurement_method"))
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("dry_indicator_yn"))
 
 			Case "water_level_elev"
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("depth_unit"))
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("water_level_depth"))
-				edp.AfterCellUPdate(sender, e.Cell.Row.Cells("measurement_method"))
+				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("measurement_method"))
 
 			Case "dry_indicator_yn"
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("water_level_depth"))
@@ -43,7 +43,7 @@ Partial Public Class ZALVALIOHandler
 			' A method change rechecks every depth, elevation, unit and remark cell in the row.
 			Case "measurement_method"
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("dry_indicator_yn"))
-				edp.AfterCellUPdate(sender, e.Cell.Row.Cells("water_level_depth"))
+				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("water_level_depth"))
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("remark"))
 
 				edp.AfterCellUpdate(sender, e.Cell.Row.Cells("corrected_depth"))

@@ -65,7 +65,7 @@ Partial Public Class ZALVALIOHandler
     Private BasicLoc As EddTable
     Private BasicWaterLevel As DataTable
     Private BasicGeology As DataTable
-    Private VI_Smp_TrsQC As EddRelation
+    Private VISample_VITestResultsQC As EddRelation
     Private Well_Location As EddRelation
     Private Well_WellConstruction As EddRelation
     Private WaterLevel_Equipment As EddRelation
@@ -75,12 +75,11 @@ Partial Public Class ZALVALIOHandler
     ' for ErrorChecking
     Private viSampleRow As DataRow
     ''' <summary>
-    ''' This Dictionary and the List DbLocations below are separate fields whose names differ only
-    ''' by the underscore. The same applies to _dbEquipment and DbEquipment, so updating one does
-    ''' not update the other.
+    ''' The database lookups of ERR190 and ERR191, misses as well as hits. The lists DbLocations and
+    ''' DbEquipment below are separate: they hold only the codes that ERR49 and ERR192 confirmed.
     ''' </summary>
-    Private _dbLocations As New Dictionary(Of String, Boolean)
-    Private _dbEquipment As New Dictionary(Of String, Boolean)
+    Private dbLocationLookups As New Dictionary(Of String, Boolean)
+    Private dbEquipmentLookups As New Dictionary(Of String, Boolean)
     Private resultChecker As Result
     Private isLoading As Boolean = False
     Private _skipUpdate As Boolean = False
@@ -114,10 +113,9 @@ Partial Public Class ZALVALIOHandler
     Private DP_HasDataRow As Boolean = False
     Private _ButtonClicked As Boolean = False
     Private companyCodes As New Dictionary(Of String, String)
-    Private foundCase As Boolean = False
-    Private IsUpperOrLower As String = String.Empty
+    Private caseLookedUp As Boolean = False
+    Private dipOrElevationCase As String = String.Empty
     Private costID As Integer = Integer.MinValue
-    Private treatmentCode As String = ""
     Private DbTreatmentCodes As New List(Of String)
 
     ''' <summary>
