@@ -18,8 +18,6 @@ Partial Public Class ZALVALIOHandler : Inherits EddCustomHandler
         ' Any exception stops all later steps, including handler wiring, relation lookups and
         ' lookup lists. The exception is only logged and is not rethrown to the caller.
         Try
-            _formatDefinition = Efd
-
             'Datatables
             _formatDefinition = Efd
             ' Bang access is the same as Tables("DataProvider_v5"), so each name must exist in the
@@ -38,9 +36,9 @@ Partial Public Class ZALVALIOHandler : Inherits EddCustomHandler
             ExtractionInjectionWells = Efd.Tables!ExtractionInjectionWells_v5
             SoilGas = Efd.Tables!SoilGas_v5
             FieldResults = Efd.Tables!FieldResults_v5
-            ' Sample is declared as DataTable, so it is cast back to EddTable wherever EddTable
-            ' members are needed.
-            Sample = CType(Efd.Tables!Sample_v5, EddTable)
+            ' Sample is declared as DataTable, so EddTable members need a cast, as at the relation
+            ' lookups.
+            Sample = Efd.Tables!Sample_v5
             TestResultQC = Efd.Tables!TestResultQC_v5
             Batch = Efd.Tables!Batch_v5
             TreatmentSystem = Efd.Tables!TreatmentSystem_v5
@@ -57,13 +55,11 @@ Partial Public Class ZALVALIOHandler : Inherits EddCustomHandler
             BasicChemistry = Efd.Tables!BasicChemistry_v5
             BasicGeology = Efd.Tables!BasicGeology_v5
 
-            ' The field is typed DataTable, so EddTable members need another cast later, as at the
-            ' relation lookups.
-            VI_Bldg_Address = CType(Efd.Tables!VI_Bldg_Address_v5, EddTable)
+            VI_Bldg_Address = Efd.Tables!VI_Bldg_Address_v5
             VI_Building_Inspection = Efd.Tables!VI_Building_Inspection_v5
             VI_Locations = Efd.Tables!VI_Locations_v5
             VI_Outdoor_Locations = Efd.Tables!VI_Outdoor_Locations_v5
-            VI_Sample = CType(Efd.Tables!VI_Samples_v5, EddTable)
+            VI_Sample = Efd.Tables!VI_Samples_v5
             VI_TestResultsQC = Efd.Tables!VI_TestResultsQC_v5
             VI_Batches = Efd.Tables!VI_Batches_v5
 
@@ -248,8 +244,6 @@ Partial Public Class ZALVALIOHandler : Inherits EddCustomHandler
                     CType(SoilGas.Columns("lithology_code"), EddColumn).Lookup = New EddLookup("material_name", "material_type_code IN ('USGS_BEDROCK_TYPE', 'MINERAL', 'USCS_SOIL_TYPE_CODE')", "material_desc", Efd.package.Tables("at_material_2"))
                 End If
             End If
-
-            Dim tableCreateOrderPos As Integer = 200
         Catch ex As Exception
             Log.Error("Error setting data handlers.", ex)
         End Try

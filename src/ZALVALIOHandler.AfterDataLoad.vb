@@ -192,7 +192,6 @@ Partial Public Class ZALVALIOHandler
                 AddError(e.Row, EddErrors.ERR65)
             End If
 
-            tr = Nothing
 
         Else
             ' While any key field is still null, the row cannot be matched, so ERR65 is cleared
@@ -211,22 +210,22 @@ Partial Public Class ZALVALIOHandler
     ''' </summary>
     Private Sub BasicChemistry_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "analysis_date".ToLower
+            Case "analysis_date"
                 ERR08ForBasicChem(e)
-            Case "cas_rn".ToLower
+            Case "cas_rn"
                 'ERR16 (does not need to the error triggered, as part of DB logic)
                 PopulateChemicalName(e)
                 ' Runs after PopulateChemicalName so that ERR14 sees the row after the name has
                 ' been filled.
                 ERR14(e)
-            Case "chemical_name".ToLower
+            Case "chemical_name"
                 'ERR15 (does need to be flagged, as part of DB logic, review if necessary)
                 PopulateCasRn(e)
             ' ERR11 reruns when either depth or the depth unit changes, so the three fields are
             ' checked together.
-            Case "depth_unit".ToLower, "start_depth".ToLower, "end_depth".ToLower
+            Case "depth_unit", "start_depth", "end_depth"
                 ERR11(e)
-            Case "detect_flag".ToLower
+            Case "detect_flag"
                 ERR22(e)
                 ERR23(e)
                 ERR26(e)
@@ -235,7 +234,7 @@ Partial Public Class ZALVALIOHandler
                 ERR51(e)
                 ERR73(e)
                 ERR74(e)
-            Case "interpreted_qualifiers".ToLower
+            Case "interpreted_qualifiers"
                 ERR51(e)
                 ERR73(e)
                 ERR74(e)
@@ -247,9 +246,9 @@ Partial Public Class ZALVALIOHandler
                 ERR91A(e)
                 ' Runs last, after the individual qualifier rules for this field.
                 VerifyQualifiers(e)
-            Case "lab_anl_method_name".ToLower
+            Case "lab_anl_method_name"
                 ERR14(e)
-            Case "lab_qualifiers".ToLower
+            Case "lab_qualifiers"
                 ERR73(e)
                 ERR74(e)
                 ERR86(e)
@@ -258,42 +257,42 @@ Partial Public Class ZALVALIOHandler
                 ERR90(e)
                 ERR91(e)
                 ERR91A(e)
-            Case "method_detection_limit".ToLower, "quantitation_limit".ToLower, "detection_limit_unit".ToLower
+            Case "method_detection_limit", "quantitation_limit", "detection_limit_unit"
                 ' Any of the three limit fields or the unit can change the ERR02 outcome.
                 ERR02(e)
-            Case "parent_sample_code".ToLower
+            Case "parent_sample_code"
                 ERR21(e)
                 ERR24(e)
-            Case "sample_date".ToLower
+            Case "sample_date"
                 ERR08ForBasicChem(e)
-            Case "sys_sample_code".ToLower
+            Case "sys_sample_code"
                 'ERR18-In the load code XML, it catches the ERR18 and logs it properly...sample_code is not in samples table.
                 ERR55(e)
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 'ERR20 now invalidates sys_loc_code and location_type not existing on Location table on Sample estimated depth 
                 ERR19(e)
                 ERR55(e)
-            Case "sample_matrix_code".ToLower
+            Case "sample_matrix_code"
                 ERR11(e)
-            Case "sample_type_code".ToLower
+            Case "sample_type_code"
                 'ERR17 (does not need to the error triggered, as part of DB logic)
                 ERR11(e)
                 ERR19(e)
                 ERR21(e)
-            Case "result_unit".ToLower
+            Case "result_unit"
                 ERR13(e)
-            Case "result_value".ToLower
+            Case "result_value"
                 ERR13(e)
                 ERR22(e)
                 ERR26(e)
-            Case "result_type_code".ToLower
+            Case "result_type_code"
                 ERR23(e)
-            Case "reportable_result".ToLower, "fraction".ToLower
+            Case "reportable_result", "fraction"
                 ERR14(e)
-            Case "reporting_detection_limit".ToLower
+            Case "reporting_detection_limit"
                 ERR02(e)
                 ERR23(e)
-            Case "validated_yn".ToLower
+            Case "validated_yn"
                 ERR12(e)
                 ERR30(e)
                 ERR43(e)
@@ -304,9 +303,9 @@ Partial Public Class ZALVALIOHandler
                 ERR90(e)
                 ERR91(e)
                 ERR91A(e)
-            Case "validation_level".ToLower
+            Case "validation_level"
                 ERR12(e)
-            Case "validator_qualifiers".ToLower
+            Case "validator_qualifiers"
                 ERR30(e)
                 ERR73(e)
                 ERR74(e)
@@ -327,7 +326,7 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub BasicGeology_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 ERR55(e)
         End Select
     End Sub
@@ -338,17 +337,17 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub BasicLoc_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "coord_sys_desc".ToLower
+            Case "coord_sys_desc"
                 ERR39(e)
-            Case "surf_elev".ToLower
+            Case "surf_elev"
                 ERR06A(e)
-            Case "depth_to_bottom_of_screen".ToLower, "depth_to_top_of_screen".ToLower
+            Case "depth_to_bottom_of_screen", "depth_to_top_of_screen"
                 ERR28(e)
-            Case "horz_datum_code".ToLower
+            Case "horz_datum_code"
                 ERR01(e)
-            Case "remark".ToLower
+            Case "remark"
                 'no error
-            Case "longitude".ToLower, "latitude".ToLower
+            Case "longitude", "latitude"
                 ERR39(e)
                 ERR48(e)
         End Select
@@ -360,7 +359,7 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub BasicWaterLevel_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 ERR55(e)
         End Select
     End Sub
@@ -371,7 +370,7 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub Batch_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "sys_sample_code".ToLower
+            Case "sys_sample_code"
                 ERR55(e)
         End Select
     End Sub
@@ -382,15 +381,15 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub Equipment_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "operation_status".ToLower
+            Case "operation_status"
                 ERR103(e)
                 ERR104(e)
                 ERR105(e)
                 ERR106(e)
-            Case "om_system_removal_date".ToLower
+            Case "om_system_removal_date"
                 ERR103(e)
                 ERR104(e)
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 ERR105(e)
                 ERR106(e)
                 ' ERR49 is given the Location table, against which sys_loc_code is checked.
@@ -404,10 +403,10 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub EquipmentParameter_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "equipment_code".ToLower
+            Case "equipment_code"
                 ' ERR192 is given the Equipment table, against which equipment_code is checked.
                 ERR192(e, Equipment)
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 ERR49(e, Location)
         End Select
     End Sub
@@ -415,9 +414,9 @@ Partial Public Class ZALVALIOHandler
 #End Region
     Private Sub EquipmentLocations_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "equipment_code".ToLower
+            Case "equipment_code"
                 ERR192(e, Equipment)
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 ERR49(e, Location)
         End Select
     End Sub
@@ -427,11 +426,11 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub TreatmentFlowVolume_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "equipment_code".ToLower
+            Case "equipment_code"
                 ERR192(e, Equipment)
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 ERR49(e, Location)
-            Case "treatment_code".ToLower
+            Case "treatment_code"
                 ERR170(e)
         End Select
     End Sub
@@ -442,7 +441,7 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub TreatmentCost_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "treatment_code".ToLower
+            Case "treatment_code"
                 ERR170(e)
         End Select
     End Sub
@@ -453,7 +452,7 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub CostUnitBreakdown_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "treatment_code".ToLower
+            Case "treatment_code"
                 ERR170(e)
         End Select
     End Sub
@@ -464,7 +463,7 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub TreatmentSystem_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "subfacility_code".ToLower
+            Case "subfacility_code"
                 ' ERR193 is given the Subfacility table, against which subfacility_code is
                 ' checked.
                 ERR193(e, Subfacility)
@@ -477,7 +476,7 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub TreatmentSysComponents_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "treatment_code".ToLower
+            Case "treatment_code"
                 ERR170(e)
         End Select
     End Sub
@@ -488,9 +487,9 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub TreatmentSysLocations_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "treatment_code".ToLower
+            Case "treatment_code"
                 ERR170(e)
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 ERR49(e, Location)
         End Select
     End Sub
@@ -501,7 +500,7 @@ Partial Public Class ZALVALIOHandler
 
     Private Sub DownholePoint_ColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
-            Case "sys_loc_code".ToLower
+            Case "sys_loc_code"
                 ERR55(e)
         End Select
     End Sub

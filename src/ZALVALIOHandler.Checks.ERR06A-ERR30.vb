@@ -298,7 +298,7 @@ Partial Public Class ZALVALIOHandler
                         ' dt_building in the package for the current facility, then codes already
                         ' confirmed by the database, and only then a database query. With no
                         ' connection, a code not in this file is always an error.
-                        If CType(_formatDefinition.package, DataSet).Tables("dt_building").Select(String.Format("facility_id={0} and subfacility_code='{1}'", _
+                        If _formatDefinition.package.Tables("dt_building").Select(String.Format("facility_id={0} and subfacility_code='{1}'", _
                                                                                                    _formatDefinition.package.Connection.FacilityId, _
                                                                                                    buildCode.Replace("'", "''"))).Length = 0 Then
                             If Not DbBuildingCodes.Contains(buildCode) Then
@@ -381,7 +381,7 @@ Partial Public Class ZALVALIOHandler
             If Not .IsNull("sample_type_code") Then
                 ' Rows.Find needs a primary key on rt_sample_type matching the type code. An
                 ' unknown type returns Nothing and clears the error.
-                Dim row As DataRow = CType(_formatDefinition.package, DataSet).Tables("rt_sample_type").Rows.Find(.Item("sample_type_code").ToString)
+                Dim row As DataRow = _formatDefinition.package.Tables("rt_sample_type").Rows.Find(.Item("sample_type_code").ToString)
                 ' needs_parent_sample "Y" requires a parent sample code and "N" forbids one. Any
                 ' other value accepts both.
                 If row IsNot Nothing AndAlso .IsNull("parent_sample_code") AndAlso _

@@ -110,7 +110,7 @@ Partial Public Class ZALVALIOHandler
                 Dim sys_loc_code As String = .Item("sys_loc_code").ToString
                 ' Rows.Find needs a primary key on the location table. A code defined in the same
                 ' file is accepted before any package or database lookup.
-                Dim locRow As DataRow = CType(VI_Locations, DataTable).Rows.Find(sys_loc_code)
+                Dim locRow As DataRow = VI_Locations.Rows.Find(sys_loc_code)
                 If locRow IsNot Nothing Then
                     RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR25)
                     Return
@@ -120,7 +120,7 @@ Partial Public Class ZALVALIOHandler
                 If Me._formatDefinition.package.Connection Is Nothing Then
                     AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EarthSoft.EDP.EddErrors.ERR25)
                 Else
-                    Dim dRows As DataRow() = CType(Me._formatDefinition.package, DataSet).Tables("dt_location").Select(String.Format("facility_id={0} and sys_loc_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, sys_loc_code.Replace("'", "''")))
+                    Dim dRows As DataRow() = Me._formatDefinition.package.Tables("dt_location").Select(String.Format("facility_id={0} and sys_loc_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, sys_loc_code.Replace("'", "''")))
 
                     ' After the file, the lookup order is the package's dt_location for this
                     ' facility, then codes already confirmed, then one database query. Quotes are
@@ -168,7 +168,7 @@ Partial Public Class ZALVALIOHandler
                 If Me._formatDefinition.package.Connection Is Nothing Then
                     AddError(e.Row, e.Row.Table.Columns("building_code"), EarthSoft.EDP.EddErrors.ERR26)
                 Else
-                    Dim dRows As DataRow() = CType(Me._formatDefinition.package, DataSet).Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, bldg_code.Replace("'", "''")))
+                    Dim dRows As DataRow() = Me._formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, bldg_code.Replace("'", "''")))
 
                     If dRows.Length = 0 Then
                         If Not Me.dbSubfacilities.Contains(bldg_code) Then
@@ -205,7 +205,7 @@ Partial Public Class ZALVALIOHandler
                 Dim bldg_code As String = .Item("building_code").ToString
                 ' Rows.Find needs a primary key on the Subfacility table. A code absent from it
                 ' clears ERR236 and skips the lookups below.
-                Dim bldgRow As DataRow = CType(Subfacility, DataTable).Rows.Find(bldg_code)
+                Dim bldgRow As DataRow = Subfacility.Rows.Find(bldg_code)
                 If bldgRow Is Nothing Then
                     RemoveError(e.Row, e.Row.Table.Columns("building_code"), EarthSoft.EDP.EddErrors.ERR236)
                     Return
@@ -214,7 +214,7 @@ Partial Public Class ZALVALIOHandler
                 If Me._formatDefinition.package.Connection Is Nothing Then
                     AddError(e.Row, e.Row.Table.Columns("building_code"), EarthSoft.EDP.EddErrors.ERR236)
                 Else
-                    Dim dRows As DataRow() = CType(Me._formatDefinition.package, DataSet).Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}' and subfacility_type<>'BUILDING'", Me._formatDefinition.package.Connection.FacilityId, bldg_code.Replace("'", "''")))
+                    Dim dRows As DataRow() = Me._formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}' and subfacility_type<>'BUILDING'", Me._formatDefinition.package.Connection.FacilityId, bldg_code.Replace("'", "''")))
 
                     If dRows.Length = 0 Then
                         ' This cache is shared with ERR37, which fills it without the
@@ -606,8 +606,8 @@ Partial Public Class ZALVALIOHandler
                     End If
                     Exit Sub
                 End If
-                If Not found AndAlso CType(Me._formatDefinition.package, DataSet).Tables("dt_location").Rows.Count > 0 Then
-                    dRows = CType(Me._formatDefinition.package, DataSet).Tables("dt_location").Select(String.Format("facility_id={0} and sys_loc_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, sys_loc_code.Replace("'", "''")))
+                If Not found AndAlso Me._formatDefinition.package.Tables("dt_location").Rows.Count > 0 Then
+                    dRows = Me._formatDefinition.package.Tables("dt_location").Select(String.Format("facility_id={0} and sys_loc_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, sys_loc_code.Replace("'", "''")))
                     If dRows.Length > 0 Then
                         found = True
                     End If
@@ -664,8 +664,8 @@ Partial Public Class ZALVALIOHandler
                     End If
                     Exit Sub
                 End If
-                If Not found AndAlso CType(Me._formatDefinition.package, DataSet).Tables("dt_equipment").Rows.Count > 0 Then
-                    dRows = CType(Me._formatDefinition.package, DataSet).Tables("dt_equipment").Select(String.Format("facility_id={0} and equipment_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, equipment_code.Replace("'", "''")))
+                If Not found AndAlso Me._formatDefinition.package.Tables("dt_equipment").Rows.Count > 0 Then
+                    dRows = Me._formatDefinition.package.Tables("dt_equipment").Select(String.Format("facility_id={0} and equipment_code='{1}'", Me._formatDefinition.package.Connection.FacilityId, equipment_code.Replace("'", "''")))
                     If dRows.Length > 0 Then
                         found = True
                     End If

@@ -65,7 +65,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.NO_SUBFACILITY_DB)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR190(ByVal e As DataColumnChangeEventArgs)
@@ -107,7 +106,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Column, EddErrors.NO_LOCATION_DB)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -146,7 +144,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Column, EddErrors.NO_EQUIPMENT_DB)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -190,7 +187,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("end_depth"), EddErrors.DEPTH_NULL)
             RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), EddErrors.DEPTH_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR51(ByVal e As DataColumnChangeEventArgs)
@@ -206,7 +202,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EddErrors.WRONG_DETECTION)
         End If
-        row = Nothing
     End Sub
 
 
@@ -227,7 +222,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EddErrors.WRONG_DETECTION_AND_MDC_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR53(ByVal e As DataColumnChangeEventArgs)
@@ -240,7 +234,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("prep_date"), EddErrors.PREPDATE_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR54(ByVal e As DataColumnChangeEventArgs)
@@ -254,7 +247,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("data_provider"), EddErrors.DATA_PROVIDER_WRONG)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -272,7 +264,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Column, EddErrors.INVALID_CHARACTER)
         End If
-        row = Nothing
     End Sub
     ''' <summary>
     ''' Same test as ERR55 with one more character in the class, reported as INVALID_CHARACTER_2.
@@ -286,7 +277,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Column, EddErrors.INVALID_CHARACTER_2)
         End If
-        row = Nothing
     End Sub
     Private Sub ERR56(ByVal e As DataColumnChangeEventArgs)
         Dim row As DataRow
@@ -298,7 +288,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("elev_accuracy_unit"), EddErrors.REQUIRED_FIELD_NULL)
         End If
-        row = Nothing
     End Sub
     ''HREMA
     Friend Sub ERR152(ByVal e As DataColumnChangeEventArgs)
@@ -323,7 +312,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.HREMA_loc_type)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -354,7 +342,6 @@ Partial Public Class ZALVALIOHandler
         Catch ex As Exception
 
         End Try
-        row = Nothing
     End Sub
     Friend Sub ERR158(ByVal e As DataColumnChangeEventArgs)
         ' passed records a confirmation from the package's dt_subfacility table, the dbSysLocCodes
@@ -408,7 +395,6 @@ Partial Public Class ZALVALIOHandler
         Catch ex As Exception
 
         End Try
-        row = Nothing
     End Sub
     'no well with staus active check
 
@@ -423,7 +409,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("top_casing_elev"), EddErrors.GROUND_ELEVATION_NULL)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -446,7 +431,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("diameter"), EddErrors.DIAMETER_UNIT_NULL)
             RemoveError(e.Row, e.Row.Table.Columns("diameter_unit"), EddErrors.DIAMETER_UNIT_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR60(ByVal e As DataColumnChangeEventArgs)
@@ -464,7 +448,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("stickup_height"), EddErrors.HEIGHT_UNIT_NULL)
             RemoveError(e.Row, e.Row.Table.Columns("stickup_unit"), EddErrors.HEIGHT_UNIT_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR61(ByVal e As DataColumnChangeEventArgs)
@@ -481,7 +464,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("sump_length"), EddErrors.SUMP_LENGTH_NULL)
             RemoveError(e.Row, e.Row.Table.Columns("sump_unit"), EddErrors.SUMP_LENGTH_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR62(ByVal e As DataColumnChangeEventArgs)
@@ -496,7 +478,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.SAMPLE_MATRIX_WRONG)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR63(ByVal e As DataColumnChangeEventArgs)
@@ -512,7 +493,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Column, EddErrors.SAMPLE_SOURCE_WRONG)
         End If
-        row = Nothing
     End Sub
 
 
@@ -529,7 +509,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.SAMPLE_TYPE_FIELD_WRONG)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR65(ByVal e As DataColumnChangeEventArgs)
@@ -545,7 +524,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.SAMPLE_TYPE_LAB_WRONG)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR66(ByVal e As DataColumnChangeEventArgs)
@@ -560,7 +538,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.PARENT_SAMPLE_NOT_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR67(ByVal e As DataColumnChangeEventArgs)
@@ -580,7 +557,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.SYS_LOC_CODE_WRONG)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR68(ByVal e As DataColumnChangeEventArgs)
@@ -604,7 +580,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("leachate_method"), EddErrors.LEACHATE_METHOD_NULL)
             RemoveError(e.Row, e.Row.Table.Columns("leachate_date"), EddErrors.LEACHATE_METHOD_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR69(ByVal e As DataColumnChangeEventArgs)
@@ -621,7 +596,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("subsample_amount"), EddErrors.SUBSAMPLE_UNIT_NULL)
             RemoveError(e.Row, e.Row.Table.Columns("subsample_amount_unit"), EddErrors.SUBSAMPLE_UNIT_NULL)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR70(ByVal e As DataColumnChangeEventArgs)
@@ -638,7 +612,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("final_volume"), EddErrors.FINAL_VOLUME_UNIT_NULL)
             RemoveError(e.Row, e.Row.Table.Columns("final_volume_unit"), EddErrors.FINAL_VOLUME_UNIT_NULL)
         End If
-        row = Nothing
     End Sub
 
 End Class

@@ -16,7 +16,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("result_type_code"), EarthSoft.EDP.EddErrors.ERR101)
         End If
-        row = Nothing
 
     End Sub
 
@@ -53,7 +52,6 @@ Partial Public Class ZALVALIOHandler
         Catch ex As Exception
 
         End Try
-        row = Nothing
     End Sub
 
     Private Sub ERR73(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -79,7 +77,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("validator_qualifiers"), EarthSoft.EDP.EddErrors.ERR103)
             RemoveError(e.Row, e.Row.Table.Columns("lab_qualifiers"), EarthSoft.EDP.EddErrors.ERR103)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR74(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -103,7 +100,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EarthSoft.EDP.EddErrors.ERR104)
 
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR75(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -121,7 +117,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("foundation_depth"), EarthSoft.EDP.EddErrors.ERR105)
             RemoveError(e.Row, e.Row.Table.Columns("foundation_depth_unit"), EarthSoft.EDP.EddErrors.ERR105)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR76(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -134,7 +129,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), EarthSoft.EDP.EddErrors.ERR106)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -182,7 +176,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("alt_coord_type_code"), EarthSoft.EDP.EddErrors.ERR107)
 
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR78(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -208,7 +201,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("building_loc_type_code"), EarthSoft.EDP.EddErrors.ERR109)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR80(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -220,7 +212,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sample_duration"), EarthSoft.EDP.EddErrors.ERR110)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR81(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -231,7 +222,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sample_duration_unit"), EarthSoft.EDP.EddErrors.ERR111)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR82(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -242,7 +232,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), EarthSoft.EDP.EddErrors.ERR112)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR83(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -253,7 +242,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("purge_pid_unit"), EarthSoft.EDP.EddErrors.ERR113)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR83a(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -273,7 +261,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("result_unit"), EarthSoft.EDP.EddErrors.ERR130)
             RemoveError(e.Row, e.Row.Table.Columns("detection_limit_unit"), EarthSoft.EDP.EddErrors.ERR130)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR84(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -284,7 +271,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), EarthSoft.EDP.EddErrors.ERR114)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR85(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -295,7 +281,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sample_method"), EarthSoft.EDP.EddErrors.ERR115)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR86(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -307,7 +292,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("lab_qualifiers"), EarthSoft.EDP.EddErrors.ERR116)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR87(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -319,7 +303,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), EarthSoft.EDP.EddErrors.ERR119)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR88(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -331,7 +314,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EarthSoft.EDP.EddErrors.ERR46)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR89(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -342,7 +324,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("validator_qualifiers"), EarthSoft.EDP.EddErrors.ERR102)
         End If
-        row = Nothing
 
     End Sub
 
@@ -354,7 +335,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), EarthSoft.EDP.EddErrors.ERR144)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR90(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -365,7 +345,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EarthSoft.EDP.EddErrors.ERR117)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR91(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -379,7 +358,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EarthSoft.EDP.EddErrors.ERR118)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR91A(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -393,7 +371,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("validator_qualifiers"), EarthSoft.EDP.EddErrors.ERR125)
         End If
-        row = Nothing
     End Sub
     Private Sub ERR92(ByVal e As System.Data.DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
@@ -406,7 +383,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("end_measure_date"), EarthSoft.EDP.EddErrors.ERR120)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR93(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -429,7 +405,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("start_depth"), EarthSoft.EDP.EddErrors.ERR66)
             RemoveError(e.Row, e.Row.Table.Columns("end_depth"), EarthSoft.EDP.EddErrors.ERR66)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR94(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -467,7 +442,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EarthSoft.EDP.EddErrors.ERR121)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -500,7 +474,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns("result_value"), EarthSoft.EDP.EddErrors.ERR42)
             RemoveError(e.Row, e.Row.Table.Columns("result_value"), EarthSoft.EDP.EddErrors.ERR40)
         End If
-        row = Nothing
     End Sub
 
     Friend Sub ERR96(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -515,7 +488,6 @@ Partial Public Class ZALVALIOHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("reporting_detection_limit"), EarthSoft.EDP.EddErrors.ERR122)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -525,15 +497,14 @@ Partial Public Class ZALVALIOHandler
         If isLoading Then
             Return
         End If
-        Dim type As String = String.Empty
         Dim row As DataRow = e.Row
         ' The material type is lower-cased and matched with LIKE '%...%', so an external_value
         ' that only contains it still returns rows. IsValidGeoCode makes the final call on those
         ' rows.
         If _formatDefinition.package.Tables.Contains("rt_remap_detail") AndAlso Not row.IsNull("material_type") AndAlso Not row.IsNull(geoUnitColumn) Then
-            Dim matchColumn As String = row("material_type").ToString.ToLowerInvariant()
-            Dim validGeoRows() As DataRow = _formatDefinition.package.Tables("rt_remap_detail").Select(String.Format("remap_code='ZALVALIO_Lithology' and external_field='{0}' and external_value like '%{1}%' and internal_value='{2}'", geoUnitColumn, System.Text.RegularExpressions.Regex.Replace(matchColumn.ToString.Replace("'", "''"), "[*%\[\]]", "[$0]"), row(geoUnitColumn).ToString.Replace("'", "''")))
-            If IsValidGeoCode(validGeoRows, matchColumn) Then
+            Dim materialType As String = row("material_type").ToString.ToLowerInvariant()
+            Dim validGeoRows() As DataRow = _formatDefinition.package.Tables("rt_remap_detail").Select(String.Format("remap_code='ZALVALIO_Lithology' and external_field='{0}' and external_value like '%{1}%' and internal_value='{2}'", geoUnitColumn, System.Text.RegularExpressions.Regex.Replace(materialType.Replace("'", "''"), "[*%\[\]]", "[$0]"), row(geoUnitColumn).ToString.Replace("'", "''")))
+            If IsValidGeoCode(validGeoRows, materialType) Then
                 RemoveError(e.Row, e.Row.Table.Columns(geoUnitColumn), EarthSoft.EDP.EddErrors.ERR124)
             Else
                 AddError(e.Row, e.Row.Table.Columns(geoUnitColumn), EarthSoft.EDP.EddErrors.ERR124)
@@ -542,7 +513,6 @@ Partial Public Class ZALVALIOHandler
             RemoveError(e.Row, e.Row.Table.Columns(geoUnitColumn), EarthSoft.EDP.EddErrors.ERR124)
         End If
 
-        row = Nothing
     End Sub
 
 End Class

@@ -580,7 +580,7 @@ Partial Public Class ZALVALIOHandler
             If (Not .IsNull(stateName) AndAlso Not .IsNull(countyName)) AndAlso Not _Err.Check(EddErrors.QualVerltB) Then
                 ' County codes are checked against the rt_county reference table held in the
                 ' format package DataSet.
-                Dim countyView As New DataView(DirectCast(_formatDefinition.package, DataSet).Tables("rt_county"))
+                Dim countyView As New DataView(_formatDefinition.package.Tables("rt_county"))
                 Dim filter As String = countyView.RowFilter
                 ' Single quotes are doubled because the values are placed inside quoted literals
                 ' in a DataView filter expression. A value such as O'Brien would otherwise end the
@@ -616,9 +616,9 @@ Partial Public Class ZALVALIOHandler
                     reportLimit < 0 Then
                 ' The error is placed on reporting_detection_limit, so edits to any of the related
                 ' columns re-evaluate it on that one cell.
-                AddError(e.Row, e.Row.Table.Columns("reporting_detection_limit"), CType(13, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("reporting_detection_limit"), EddErrors.ERR_NEGATIVE_OTHER_RADIOLOGICAL)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("reporting_detection_limit"), CType(13, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("reporting_detection_limit"), EddErrors.ERR_NEGATIVE_OTHER_RADIOLOGICAL)
             End If
         End With
     End Sub

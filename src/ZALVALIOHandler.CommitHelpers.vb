@@ -742,8 +742,8 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
     Public Function GetTreatmentSystemEUID(ByVal eddRow As DataRow) As Integer
         With eddRow
             Dim ds As New DataSet
-            Dim sb As New Text.StringBuilder("select euid from dt_treatment where facility_id={0} and treatment_code='{1}'")
-            _formatDefinition.package.Connection.Fill(ds, "dt_treatment", New SafeSqlString(String.Format(sb.ToString, _formatDefinition.package.Connection.FacilityId, .Item("treatment_code").ToString.Replace("'", "''"))))
+            Dim sql As String = "select euid from dt_treatment where facility_id={0} and treatment_code='{1}'"
+            _formatDefinition.package.Connection.Fill(ds, "dt_treatment", New SafeSqlString(String.Format(sql, _formatDefinition.package.Connection.FacilityId, .Item("treatment_code").ToString.Replace("'", "''"))))
 
             If ds.Tables("dt_treatment").Rows.Count > 0 Then
                 Return CInt(ds.Tables("dt_treatment").Rows(0)("euid"))
@@ -760,10 +760,10 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
     Public Function GetCostIDDB(ByVal eddRow As DataRow) As Integer
         With eddRow
             Dim ds As New DataSet
-            Dim sb As New Text.StringBuilder("select cost_id from dt_cost where facility_id={0} and object_euid={1} and cost_type='{2}' and start_date='{3}'")
+            Dim sql As String = "select cost_id from dt_cost where facility_id={0} and object_euid={1} and cost_type='{2}' and start_date='{3}'"
 
 
-            _formatDefinition.package.Connection.Fill(ds, "dt_cost", New SafeSqlString(String.Format(sb.ToString, _formatDefinition.package.Connection.FacilityId, GetTreatmentSystemEUID(eddRow), .Item("cost_type").ToString.Replace("'", "''"), .Item("start_date").ToString.Replace("'", "''"))))
+            _formatDefinition.package.Connection.Fill(ds, "dt_cost", New SafeSqlString(String.Format(sql, _formatDefinition.package.Connection.FacilityId, GetTreatmentSystemEUID(eddRow), .Item("cost_type").ToString.Replace("'", "''"), .Item("start_date").ToString.Replace("'", "''"))))
 
             If ds.Tables("dt_cost").Rows.Count > 0 Then
                 Return CInt(ds.Tables("dt_cost").Rows(0)("cost_id"))
@@ -844,10 +844,6 @@ AndAlso eddRow.IsNull("depth_to_bottom_of_well") _
             long_min = LongMin
             long_max = LongMax
         End Sub
-
-    End Class
-
-    Partial Private Class EastNorthBoundingBoxUTM
 
     End Class
 

@@ -46,7 +46,7 @@ Partial Public Class ZALVALIOHandler
                 ' key. It matches on the cell's display text, and returns Nothing when the code is
                 ' not an outdoor location.
                 Dim row As DataRow = VI_Outdoor_Locations.Rows.Find(e.Cell.Text)
-                If row Is Nothing = False Then
+                If row IsNot Nothing Then
                     edp.RefreshGrid(edp.mgrds_EDD.Item(VI_Locations.TableName), False)
                 End If
             ' Only county changes trigger the state re-check.
