@@ -7,12 +7,6 @@ Imports EarthSoft.Common.Data
 Imports log4net
 
 Partial Public Class ZALVALIOHandler : Inherits EddCustomHandler
-    'Define Variables
-
-
-    'DECODE LOOKUPS
-    Private _cachedKeys As List(Of String)
-
     'Add Data Handlers
     Public Overrides Sub AddDataHandlers(ByRef Efd As EddFormatDefinition)
         ' Any exception stops all later steps, including handler wiring, relation lookups and

@@ -44,6 +44,10 @@ Partial Public Class ZALVALIOHandler
                     RemoveError(e.Row, e.Row.Table.Columns("loc_type"), EarthSoft.EDP.EddErrors.ERR45)
                 End If
             Else
+                ' Rows in other tables cannot carry this error themselves. Instead, the Location row with
+                ' the same sys_loc_code is looked up and checked again. This way, adding or editing a Well
+                ' or WellConstruction row can clear or raise ERR45 on that location. Rows.Find needs a
+                ' primary key on Location.
                 If Not row.IsNull("sys_loc_code") AndAlso Location.Rows.Find(locCode) IsNot Nothing Then
                     Dim locRow As DataRow = Location.Rows.Find(locCode)
                     ERR72(New DataColumnChangeEventArgs(locRow, Location.Columns("loc_type"), locRow("loc_type")))
@@ -57,10 +61,6 @@ Partial Public Class ZALVALIOHandler
     Private Sub ERR73(ByVal e As System.Data.DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
         Dim detectFlag As String = row("detect_flag").ToString.ToUpperInvariant
-        ' Rows in other tables cannot carry this error themselves. Instead, the Location row with
-        ' the same sys_loc_code is looked up and checked again. This way, adding or editing a Well
-        ' or WellConstruction row can clear or raise ERR45 on that location. Rows.Find needs a
-        ' primary key on Location.
         If row.IsNull("validator_qualifiers") AndAlso row.IsNull("lab_qualifiers") AndAlso Not row.IsNull("interpreted_qualifiers") AndAlso (detectFlag = "Y" OrElse detectFlag = "N") Then
             ' If validated_yn is neither Y nor N, neither branch runs and earlier ERR103 marks
             ' stay as they are.
@@ -86,9 +86,6 @@ Partial Public Class ZALVALIOHandler
             ' given without lab or interpreted qualifiers.
             If Not row.IsNull("validator_qualifiers") AndAlso row.IsNull("lab_qualifiers") AndAlso row.IsNull("interpreted_qualifiers") Then
 
-                ' ERR94 checks the parent subfacility in this order: the Subfacility table of this
-                ' submission, then the dbSubfacilities cache, then the database. The checks are
-                ' skipped, and the error cleared, when there is no connection.
                 AddError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EarthSoft.EDP.EddErrors.ERR104)
             ElseIf Not row.IsNull("lab_qualifiers") AndAlso row.IsNull("validator_qualifiers") AndAlso row.IsNull("interpreted_qualifiers") Then
 
@@ -407,6 +404,11 @@ Partial Public Class ZALVALIOHandler
         End If
     End Sub
 
+    ''' <summary>
+    ''' Checks the parent subfacility in this order: the Subfacility table of this submission, then
+    ''' the dbSubfacilities cache, then the database. The checks are skipped, and the error cleared,
+    ''' when there is no connection.
+    ''' </summary>
     Private Sub ERR94(ByVal e As System.Data.DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
         If Not row.IsNull("parent_subfacility_code") AndAlso _formatDefinition.package.Connection IsNot Nothing Then

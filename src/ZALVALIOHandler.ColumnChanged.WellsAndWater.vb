@@ -5,8 +5,6 @@ Imports EarthSoft.EDP.Checks
 Partial Public Class ZALVALIOHandler
     Inherits EddCustomHandler
 
-    Private ErrorLabels As List(Of String)
-
 #Region "ColumnChanged Event"
 
 #Region "VI_Test Table"

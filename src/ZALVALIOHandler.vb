@@ -28,10 +28,6 @@ Partial Public Class ZALVALIOHandler
             Return Nothing
         End Get
     End Property
-    Private _efd As EddFormatDefinition
-
-    Private pkg As EddPackage = Nothing
-
     ' for populate the driver block
     Private DataProvider As DataTable
     Private Subfacility As EddTable
@@ -72,8 +68,6 @@ Partial Public Class ZALVALIOHandler
     Private Sample_Location As EddRelation
     Private VISample_VILocation As EddRelation
     Private Subfacility_BldgAddress As EddRelation
-    ' for ErrorChecking
-    Private viSampleRow As DataRow
     ''' <summary>
     ''' The database lookups of ERR190 and ERR191, misses as well as hits. The lists DbLocations and
     ''' DbEquipment below are separate: they hold only the codes that ERR49 and ERR192 confirmed.
@@ -83,13 +77,10 @@ Partial Public Class ZALVALIOHandler
     Private resultChecker As Result
     Private isLoading As Boolean = False
     Private _skipUpdate As Boolean = False
-    Private qcUpdateSysLocCode As Boolean = False
-    Private samplerResource As String = String.Empty
 
     Private CoordBounds As New List(Of BoundingBox)
     Private EastNorthCoordBoundsUTM As New List(Of EastNorthBoundingBoxUTM) 'CAP-112
     Private SurfElevBounds As New List(Of surfElevLimits)
-    Private duplicateSamples As New List(Of String)
     Private accuracyUnits As New Dictionary(Of String, String)
     Private dbSysLocCodes As New List(Of String)
     Private dbSubfacilities As New List(Of String)
@@ -111,11 +102,9 @@ Partial Public Class ZALVALIOHandler
     Private skipAnalytePopulate As Boolean = False
     Private DP_Lookup As New Dictionary(Of String, Dictionary(Of String, EddLookup))
     Private DP_HasDataRow As Boolean = False
-    Private _ButtonClicked As Boolean = False
     Private companyCodes As New Dictionary(Of String, String)
     Private caseLookedUp As Boolean = False
     Private dipOrElevationCase As String = String.Empty
-    Private costID As Integer = Integer.MinValue
     Private DbTreatmentCodes As New List(Of String)
 
     ''' <summary>
