@@ -459,7 +459,6 @@ Partial Public Class ZALVALIOHandler
 	Public Sub DRP_CrossCheck(ByVal sender As Object, ByVal e As DataRowChangeEventArgs)
 		Try
 			Dim addRelation As Boolean = False
-			Dim remove As Boolean = False
 
 			'This section decides as to whether or not the relation should be 
 			'added or removed
